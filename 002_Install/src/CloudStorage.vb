@@ -3,6 +3,8 @@ Imports Amazon
 Imports Amazon.S3
 Imports Amazon.S3.Model
 
+Namespace Global.LanraLor.CloudStorage
+
 Public Class CloudStorage
 
     Dim _accessKeyID As String = "YOUR_ACCESS_KEY_ID"
@@ -26,6 +28,12 @@ Public Class CloudStorage
     Sub New()
         ' One client is built per instance from the two credential fields, and both download
         ' methods share it.
+        ' The S3ServiceURL setting of the app's .config, when present, points the client at another endpoint.
+        Dim serviceURL As String = System.Configuration.ConfigurationManager.AppSettings("S3ServiceURL")
+        If serviceURL IsNot Nothing Then
+            _client = CType(AWSClientFactory.CreateAmazonS3Client(_accessKeyID, _secretAccessKeyID, New AmazonS3Config With {.ServiceURL = serviceURL, .ForcePathStyle = True}), AmazonS3Client)
+            Return
+        End If
         _client = CType(AWSClientFactory.CreateAmazonS3Client(_accessKeyID, _secretAccessKeyID), AmazonS3Client)
     End Sub
 
@@ -37,9 +45,8 @@ Public Class CloudStorage
 
             ' A metadata request runs first to learn the object's size; a size of zero skips the
             ' download and the method returns Nothing without raising an error.
-            Using MetadataResponse As GetObjectMetadataResponse = _client.GetObjectMetadata(New GetObjectMetadataRequest With {.BucketName = SourceBucket, .Key = SourceKey})
+            Dim MetadataResponse As GetObjectMetadataResponse = _client.GetObjectMetadata(New GetObjectMetadataRequest With {.BucketName = SourceBucket, .Key = SourceKey})
                 TotalBytes = MetadataResponse.ContentLength
-            End Using
 
             If TotalBytes > 0 Then
                 Using ObjectResponse As GetObjectResponse = _client.GetObject(New GetObjectRequest With {.BucketName = SourceBucket, .Key = SourceKey})
@@ -79,9 +86,8 @@ Public Class CloudStorage
             Dim TotalBytes As Long = 0
             Dim BytesDownloaded As Long = 0
 
-            Using MetadataResponse As GetObjectMetadataResponse = _client.GetObjectMetadata(New GetObjectMetadataRequest With {.BucketName = SourceBucket, .Key = SourceKey})
+            Dim MetadataResponse As GetObjectMetadataResponse = _client.GetObjectMetadata(New GetObjectMetadataRequest With {.BucketName = SourceBucket, .Key = SourceKey})
                 TotalBytes = MetadataResponse.ContentLength
-            End Using
 
             If TotalBytes > 0 Then
                 Using ObjectResponse As GetObjectResponse = _client.GetObject(New GetObjectRequest With {.BucketName = SourceBucket, .Key = SourceKey})
@@ -119,3 +125,5 @@ Public Class CloudStorage
     End Function
 
 End Class
+
+End Namespace

@@ -9,6 +9,7 @@ Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text
 Imports System.Threading
+Imports System.Threading.Tasks
 Imports System.Diagnostics
 Imports System.ServiceProcess
 
@@ -16,6 +17,7 @@ Imports Install.LanraLor.Install.SyncTime
 Imports Install.My
 
 Imports System.Net.NetworkInformation
+Imports System.Xml
 
 
 #End Region
@@ -36,13 +38,28 @@ Partial Public Class Wizard
     '------------------------------------------------------------------------------------------
     ' Splashtop
     '------------------------------------------------------------------------------------------
-    Private Const SplashtopCommandOptions As String = " prevercheck /s /i dcode=<DEPLOYMENT_CODE>,confirm_d=0,hidewindow=1,req_perm=0"
 
     '------------------------------------------------------------------------------------------
     ' Team Viewer
     '------------------------------------------------------------------------------------------
 
 #End Region
+
+    Private Function IsAlexaEnabledInPubNubXml() As Boolean
+        Try
+            Dim pubNubRelayXML As String = My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\PubNubRelay.xml"
+            If File.Exists(pubNubRelayXML) Then
+                Dim xmldoc As New XmlDocument
+                xmldoc.Load(pubNubRelayXML)
+                For Each xmlnp As XmlElement In xmldoc.GetElementsByTagName("AlexaDevice")
+                    Return True
+                Next
+            End If
+        Catch e As Exception
+            Trace.WriteLine("Exception parsing PubNubRelay.xml file: " & e.ToString)
+        End Try
+        Return False
+    End Function
 
     Private Function IsAlexaEnabledInPubNubLogs() As Boolean
         Dim logFolder As String = My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData + "\Log"
@@ -162,6 +179,7 @@ Partial Public Class Wizard
 
     Public Function InstallLatestDotNetVersionRequired() As Boolean
         Try
+            'make sure we are running windows 7
             If Environment.OSVersion.Version.Major = 6 AndAlso Environment.OSVersion.Version.Minor = 1 Then
 
                 Dim updateRequired As Boolean = True
@@ -195,6 +213,8 @@ Partial Public Class Wizard
 
         Dim dotNetExe As String = DownloadSharedFile(installPath, "NDP472-KB4054530-x86-x64-AllOS-ENU.exe", "NDP472-KB4054530-x86-x64-AllOS-ENU.md5")
         If dotNetExe IsNot Nothing Then
+            ' Command line option:  /q suppresses any UI during the installation so that it runs silently with no user interaction; 
+            ' /norestart prevents the installer from restarting the computer       
             Dim param As String = "/q /norestart"
 
             If RunCmdUsingShellExecute(dotNetExe, param, True) Then
@@ -217,6 +237,7 @@ Partial Public Class Wizard
         Dim skipInstallStr As Object
         Dim skipInstall As Boolean = False
 
+        ' Get the flag indicating if we should skip the splashtop installation, default is false
         skipInstallStr = HelperFunctions.GetSoftwareRegistryKeyValue("HKEY_LOCAL_MACHINE\SOFTWARE\DordaLix\LanraLor", SkipRemoteAccessInstallRegistryKeyName)
         If skipInstallStr IsNot Nothing Then skipInstall = CType(skipInstallStr, Boolean)
         Trace.WriteLine("Skip Remote Access Installation: " & skipInstall)
@@ -263,6 +284,7 @@ Partial Public Class Wizard
             Dim cloudName As Object = Nothing
             Dim retryCount As Integer = 0
 
+            ' Make sure registry has been updated before we try to get the cloud id number
             Do
                 cloudName = HelperFunctions.GetSoftwareRegistryKeyValue(SplashtopRegistryKey, SplashtopRegistryCloudComputerName)
                 If cloudName IsNot Nothing Then
@@ -302,11 +324,13 @@ Partial Public Class Wizard
 
     Public Function RemoveTeamViewer() As Boolean
         Dim bSuccess As Boolean
+        'remove TeamViewer if it has been previously installed
         Dim installedVersion As Object = HelperFunctions.GetSoftwareRegistryKeyValue("HKEY_LOCAL_MACHINE\SOFTWARE\DordaLix\LanraLor", TeamViewerRegistryKeyName)
         If installedVersion IsNot Nothing Then
 
             Trace.WriteLine("Uninstalling TeamViewer")
 
+            'uninstall TeamViewer if a previous version has been installed
             ' Uninstall TeamViewer from the current location
             Dim unInstallCmd As String = My.Computer.FileSystem.SpecialDirectories.ProgramFiles + "\TeamViewer\Uninstall.exe"
             If IO.File.Exists(unInstallCmd) Then
@@ -479,12 +503,14 @@ Partial Public Class Wizard
         Dim forceInstall As Boolean = False
         Dim installedVersion As Double = 0
 
+        'skip installing and updating TeamViewer during the installation task
         skipInstallStr = HelperFunctions.GetSoftwareRegistryKeyValue("HKEY_LOCAL_MACHINE\SOFTWARE\DordaLix\LanraLor", SkipTeamViewerInstallRegistryKeyName)
         If skipInstallStr IsNot Nothing Then skipInstall = CType(skipInstallStr, Boolean)
         If Not skipInstall Then
             skipInstallStr = HelperFunctions.GetSoftwareRegistryKeyValue("HKEY_LOCAL_MACHINE\SOFTWARE\DordaLix\LanraLor", TeamViewerRegistryKeyName)
             If skipInstallStr IsNot Nothing Then installedVersion = CType(skipInstallStr, Double)
 
+            'this is a registry tweak that enables all clients to install and update TeamViewer, this will force installing TeamViewer on client that is not a casaserver or musicbox
             skipInstallStr = HelperFunctions.GetSoftwareRegistryKeyValue("HKEY_LOCAL_MACHINE\SOFTWARE\DordaLix\LanraLor", ForceTeamViewerInstallRegistryKeyName)
             If skipInstallStr IsNot Nothing Then forceInstall = CType(skipInstallStr, Boolean)
 
@@ -534,11 +560,21 @@ Partial Public Class Wizard
                 End If
             End If
 
+            ' get the MAC address to assign to this computer
             Dim macAddress As String = GetMACAddress()
             If macAddress IsNot Nothing Then
 
                 Trace.WriteLine("Installing TeamViewer")
 
+                ' Installation options:
+                '                       /INSTALLLOCATION="[DIR]"         sets a different installation directory (fit to your system languages).
+                '                       /qn                              installs in silently mode.
+                '                       /norestart                       prevents the installer from performing a reboot at the end of the installation.
+                '                       CUSTOMCONFIGID="YourID"          connects the client to your TeamViewer account (with Config ID).
+                '                       ASSIGNMENTOPTIONS="--grant-easy-access"   assigns the host to your account (optional).
+                '                       APITOKEN                         The API token (is available in TeamViewer Management Console → "Edit Profile")
+                
+                ' SETTINGSFILE only works for TeamViewer 15 and higher
                 Dim TV15Options As String = String.Format(" /qn CUSTOMCONFIGID=<CUSTOM_CONFIG_ID> APITOKEN=<API_TOKEN> SETTINGSFILE={0} ASSIGNMENTOPTIONS=""--alias {1} --grant-easy-access --reassign --group-id <GROUP_ID>""", settingsFileExists, macAddress)
                 If RunMSIExec(ProcessStepEnum.InstallDevTool, "/i """ + msiFileExists + """" + TV15Options) Then
                     HelperFunctions.SaveSoftwareRegistryKeyValue("HKEY_LOCAL_MACHINE\SOFTWARE\DordaLix\LanraLor", TeamViewerRegistryKeyName, Convert.ToString(TeamViewerVersion))
@@ -555,6 +591,307 @@ Partial Public Class Wizard
         Else
             InstallWarnings = True
         End If
+    End Sub
+
+    '------------------------------------------------------------------------------------------
+    ' Running the Windows tools
+    '------------------------------------------------------------------------------------------
+
+    ''' <summary>
+    ''' Runs fileName with arguments and waits up to timeoutSeconds; True when it exits with 0.
+    ''' </summary>
+    Public Function RunCmd(ByVal fileName As String, ByVal arguments As String, ByVal timeoutSeconds As Integer) As Boolean
+        Trace.WriteLine("Run: " & fileName & " " & arguments)
+        Dim exitCode As Integer = HelperFunctions.RunProcess(fileName, arguments, timeoutSeconds)
+        If exitCode <> 0 Then Trace.WriteLine(fileName & " exited with " & exitCode)
+        Return exitCode = 0
+    End Function
+
+    ''' <summary>
+    ''' Starts fileName through the shell; when wait is True, waits for it and tells whether it
+    ''' exited with 0.
+    ''' </summary>
+    Public Function RunCmdUsingShellExecute(ByVal fileName As String, ByVal arguments As String, ByVal wait As Boolean) As Boolean
+        Try
+            Trace.WriteLine("Shell execute: " & fileName & " " & arguments)
+            Using proc As Process = Process.Start(New ProcessStartInfo(fileName, arguments) With {.UseShellExecute = True})
+                If Not wait Then Return True
+                proc.WaitForExit()
+                Return proc.ExitCode = 0
+            End Using
+        Catch ex As Exception
+            Trace.WriteLine("Unable to start " & fileName & ": " & ex.Message)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Runs msiexec with arguments, moving the step's progress while it runs; True on success
+    ''' (3010: success, restart required).
+    ''' </summary>
+    Public Function RunMSIExec(ByVal processStep As ProcessStepEnum, ByVal arguments As String) As Boolean
+        Trace.WriteLine("msiexec " & arguments)
+        Dim msiexecRun As Task(Of Integer) = Task.Run(Function() HelperFunctions.RunProcess("msiexec.exe", arguments, 1800))
+        Dim percent As Integer = 0
+        While Not msiexecRun.Wait(100)
+            percent = Math.Min(percent + 1, 95)
+            ProgressBarUpdate(processStep, percent)
+        End While
+        ProgressBarUpdate(processStep, 100)
+        Trace.WriteLine("msiexec exited with " & msiexecRun.Result)
+        Return msiexecRun.Result = 0 OrElse msiexecRun.Result = 3010
+    End Function
+
+    ''' <summary>
+    ''' Sets a service's start mode with sc; startMode is sc's word: auto, demand or disabled.
+    ''' </summary>
+    Public Function ChangeServiceStartMode(ByVal serviceName As String, ByVal startMode As String) As Boolean
+        Return RunCmd("sc.exe", "config """ & serviceName & """ start= " & startMode, 60)
+    End Function
+
+    Public Sub StartService(ByVal serviceName As String, ByVal displayName As String)
+        If RunCmd("sc.exe", "start """ & serviceName & """", 60) Then
+            Trace.WriteLine("Started service " & If(displayName, serviceName))
+        Else
+            Trace.WriteLine("Failed to start service " & If(displayName, serviceName))
+        End If
+    End Sub
+
+    Public Sub UnRegisterService(ByVal serviceName As String)
+        If RunCmd("sc.exe", "delete """ & serviceName & """", 60) Then
+            Trace.WriteLine("Removed service " & serviceName)
+        Else
+            Trace.WriteLine("Failed to remove service " & serviceName)
+        End If
+    End Sub
+
+    Public Sub KillProcess(ByVal processName As String)
+        For Each proc As Process In Process.GetProcessesByName(processName)
+            Try
+                proc.Kill()
+                proc.WaitForExit(10000)
+                Trace.WriteLine("Stopped process " & processName)
+            Catch ex As Exception
+                Trace.WriteLine("Unable to stop process " & processName & ": " & ex.Message)
+            End Try
+        Next
+    End Sub
+
+    '------------------------------------------------------------------------------------------
+    ' Installed files
+    '------------------------------------------------------------------------------------------
+
+    ''' <summary>
+    ''' Copies the files of sourceFolder that match pattern into destFolder, overwriting.
+    ''' </summary>
+    Public Sub CopyFiles(ByVal sourceFolder As String, ByVal pattern As String, ByVal destFolder As String)
+        If Not Directory.Exists(sourceFolder) Then Return
+        Try
+            Directory.CreateDirectory(destFolder)
+            For Each sourceFile As String In Directory.GetFiles(sourceFolder, pattern)
+                File.Copy(sourceFile, Path.Combine(destFolder, Path.GetFileName(sourceFile)), True)
+            Next
+        Catch ex As Exception
+            Trace.WriteLine("Unable to copy " & sourceFolder & "\" & pattern & " to " & destFolder & ": " & ex.Message)
+        End Try
+    End Sub
+
+    Public Sub CopyFile(ByVal sourceFile As String, ByVal destFile As String, ByVal overwrite As Boolean)
+        If Not File.Exists(sourceFile) OrElse (File.Exists(destFile) AndAlso Not overwrite) Then Return
+        Try
+            Directory.CreateDirectory(Path.GetDirectoryName(destFile))
+            File.Copy(sourceFile, destFile, overwrite)
+        Catch ex As Exception
+            Trace.WriteLine("Unable to copy " & sourceFile & " to " & destFile & ": " & ex.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Copies the control modules of the Templates folder that the shared data folder lacks; returns
+    ''' how many were copied.
+    ''' </summary>
+    Public Function CreateControlModulesFromTemplates() As Integer
+        Dim templates As String = InstallPath & "\ControlModules\Templates"
+        Dim controlModules As String = My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\ControlModules"
+        Dim count As Integer = 0
+        If Directory.Exists(templates) Then
+            Directory.CreateDirectory(controlModules)
+            For Each template As String In Directory.GetFiles(templates)
+                Dim controlModule As String = Path.Combine(controlModules, Path.GetFileName(template))
+                If Not File.Exists(controlModule) Then
+                    File.Copy(template, controlModule)
+                    count += 1
+                End If
+            Next
+        End If
+        Return count
+    End Function
+
+    ''' <summary>
+    ''' Deletes the ASP.NET temporary files of a web application so that it is compiled anew.
+    ''' </summary>
+    Public Sub ClearAspNetTempFolder(ByVal appName As String)
+        Dim tempFolder As String = Path.Combine(Runtime.InteropServices.RuntimeEnvironment.GetRuntimeDirectory(), "Temporary ASP.NET Files", appName)
+        Try
+            If Directory.Exists(tempFolder) Then Directory.Delete(tempFolder, True)
+        Catch ex As Exception
+            Trace.WriteLine("Unable to clear " & tempFolder & ": " & ex.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Puts the services' log4net configuration into the shared data folder unless one is there.
+    ''' </summary>
+    Public Sub SetupLog4NetConfig()
+        Directory.CreateDirectory(My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Log")
+        CopyFile(InstallPath & "\log4net.config", My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\log4net.config", False)
+    End Sub
+
+    '------------------------------------------------------------------------------------------
+    ' Libraries and drivers
+    '------------------------------------------------------------------------------------------
+
+    ''' <summary>
+    ''' Runs the VC++ library installers found in installFolder (or the local install folder) and
+    ''' registers the ATL library; the 2015-2022 one only when VCLibsVersion is not recorded yet.
+    ''' </summary>
+    Public Sub RunVCRedistAndRegDll(ByVal installFolder As String)
+        Dim folder As String = If(LocalInstall, LocalInstallPath, installFolder)
+        Dim vcLibsInstalled As Boolean = VCLibsVersion.Equals(HelperFunctions.GetSoftwareRegistryKeyValue("HKEY_LOCAL_MACHINE\SOFTWARE\DordaLix\LanraLor", VCLibsVersionKeyName))
+        For Each setup As String() In {New String() {"vcredist_x86.exe", "/q"}, New String() {"vcredist_x86_2010.exe", "/q /norestart"}, New String() {"vcredist_x86_2022.exe", "/install /quiet /norestart"}}
+            Dim setupFile As String = folder & "\" & setup(0)
+            If setup(0) = "vcredist_x86_2022.exe" AndAlso vcLibsInstalled Then Continue For
+            If File.Exists(setupFile) AndAlso RunCmd(setupFile, setup(1), 600) AndAlso setup(0) = "vcredist_x86_2022.exe" Then
+                HelperFunctions.SaveSoftwareRegistryKeyValue("HKEY_LOCAL_MACHINE\SOFTWARE\DordaLix\LanraLor", VCLibsVersionKeyName, VCLibsVersion)
+            End If
+        Next
+        RunCmd("regsvr32.exe", "/s atl.dll", 60)
+    End Sub
+
+    Public Sub RegisterLanraLorHwDll()
+        If RunCmd("regsvr32.exe", "/s """ & InstallPath & "\LanraLorHw.dll""", 60) Then
+            Trace.WriteLine("Registered LanraLorHw.dll")
+        Else
+            Trace.WriteLine("Failed to register LanraLorHw.dll")
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Adds and installs the drivers of an INF folder below the install folder with pnputil.
+    ''' </summary>
+    Public Function RunDriverInstall(ByVal infFolder As String) As Boolean
+        Return RunCmd("pnputil.exe", "/add-driver """ & InstallPath & "\" & infFolder & "\*.inf"" /install", 300)
+    End Function
+
+    '------------------------------------------------------------------------------------------
+    ' IIS
+    '------------------------------------------------------------------------------------------
+
+    ''' <summary>
+    ''' Enables Windows features through DISM; True when all of them were enabled.
+    ''' </summary>
+    Public Function InstallFeature(ByVal features As List(Of String)) As Boolean
+        Dim arguments As String = "/online /enable-feature /norestart /quiet"
+        For Each feature As String In features
+            arguments &= " /featurename:" & feature
+        Next
+        Return RunCmd("dism.exe", arguments, 1800)
+    End Function
+
+    ''' <summary>
+    ''' Adds the .json and .otf MIME types to IIS's staticContent section when it lacks them.
+    ''' </summary>
+    Public Sub CheckIISForJsonAndOtfMimeTypes()
+        Dim appCmd As String = Environment.SystemDirectory & "\inetsrv\appcmd.exe"
+        Dim section As New Xml.XmlDocument
+        Try
+            Dim proc As Process = Process.Start(New ProcessStartInfo(appCmd.Replace("\"c, Path.DirectorySeparatorChar), GetIISStaticContentSectionArgument) With {
+                .UseShellExecute = False, .RedirectStandardOutput = True, .CreateNoWindow = True})
+            section.LoadXml(proc.StandardOutput.ReadToEnd())
+            proc.WaitForExit()
+        Catch ex As Exception
+            Trace.WriteLine("Unable to read IIS's staticContent section: " & ex.Message)
+            Return
+        End Try
+        For Each mimeType As String() In {New String() {".json", SetJsonMimeTypeArgument}, New String() {".otf", SetOtfMumeTypeArgument}}
+            If section.SelectSingleNode("//mimeMap[@fileExtension='" & mimeType(0) & "']") Is Nothing Then
+                If RunCmd(appCmd, mimeType(1), 60) Then
+                    Trace.WriteLine("Added the " & mimeType(0) & " MIME type to IIS")
+                Else
+                    Trace.WriteLine("Failed to add the " & mimeType(0) & " MIME type to IIS")
+                End If
+            Else
+                Trace.WriteLine("IIS already serves " & mimeType(0) & " files")
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Runs the WCF registration tool of .NET 3.0 with arguments.
+    ''' </summary>
+    Public Function RunServiceModelReg(ByVal arguments As String, ByVal processStep As ProcessStepEnum) As Boolean
+        ProgressBarUpdate(processStep, 25)
+        Dim serviceModelReg As String = Environment.GetFolderPath(Environment.SpecialFolder.Windows) & "\Microsoft.NET\Framework\v3.0\Windows Communication Foundation\ServiceModelReg.exe"
+        If Not File.Exists(serviceModelReg) Then serviceModelReg = "ServiceModelReg.exe"
+        Dim result As Boolean = RunCmd(serviceModelReg, arguments, 600)
+        ProgressBarUpdate(processStep, 50)
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' Registers ASP.NET 4 with IIS through aspnet_regiis.
+    ''' </summary>
+    Public Function RunASPNet_RegIIS(ByVal processStep As ProcessStepEnum) As Boolean
+        ProgressBarUpdate(processStep, 75)
+        Dim aspNetRegIIS As String = Path.Combine(Runtime.InteropServices.RuntimeEnvironment.GetRuntimeDirectory(), "aspnet_regiis.exe")
+        If Not File.Exists(aspNetRegIIS) Then aspNetRegIIS = "aspnet_regiis.exe"
+        Dim result As Boolean = RunCmd(aspNetRegIIS, "-i", 600)
+        ProgressBarUpdate(processStep, 100)
+        Return result
+    End Function
+
+    '------------------------------------------------------------------------------------------
+    ' Uninstall entry and shortcuts
+    '------------------------------------------------------------------------------------------
+
+    Private Const UninstallEntryKey As String = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall\LanraLor"
+
+    ''' <summary>
+    ''' Copies this installer into the install folder and registers it as the uninstall entry, which
+    ''' starts it in uninstall mode.
+    ''' </summary>
+    Public Sub CreateUninstallApp()
+        Try
+            Dim uninstallExe As String = InstallPath & "\Install.exe"
+            Directory.CreateDirectory(InstallPath)
+            If Not String.Equals(Path.GetFullPath(Windows.Forms.Application.ExecutablePath), Path.GetFullPath(uninstallExe), StringComparison.OrdinalIgnoreCase) Then
+                File.Copy(Windows.Forms.Application.ExecutablePath, uninstallExe, True)
+                If File.Exists(Windows.Forms.Application.ExecutablePath & ".config") Then File.Copy(Windows.Forms.Application.ExecutablePath & ".config", uninstallExe & ".config", True)
+            End If
+            HelperFunctions.SaveSoftwareRegistryKeyValue(UninstallEntryKey, "DisplayName", "LanraLor")
+            HelperFunctions.SaveSoftwareRegistryKeyValue(UninstallEntryKey, "DisplayVersion", Windows.Forms.Application.ProductVersion)
+            HelperFunctions.SaveSoftwareRegistryKeyValue(UninstallEntryKey, "Publisher", "DordaLix")
+            HelperFunctions.SaveSoftwareRegistryKeyValue(UninstallEntryKey, "UninstallString", """" & uninstallExe & """ /uninstall")
+            Trace.WriteLine("Created the uninstall entry: " & uninstallExe & " /uninstall")
+        Catch ex As Exception
+            Trace.WriteLine("Failed to create the uninstall entry: " & ex.ToString())
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Removes the start menu folder and the uninstall entry of a previous installation.
+    ''' </summary>
+    Public Sub DeletePreviousShortcuts()
+        Try
+            Dim programsFolder As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonPrograms) & "\LanraLor"
+            If Directory.Exists(programsFolder) Then Directory.Delete(programsFolder, True)
+            For Each valueName As String In {"DisplayName", "DisplayVersion", "Publisher", "UninstallString"}
+                HelperFunctions.SaveSoftwareRegistryKeyValue(UninstallEntryKey, valueName, Nothing)
+            Next
+            Trace.WriteLine("Deleted previous shortcuts and uninstall entry")
+        Catch ex As Exception
+            Trace.WriteLine("Failed to delete previous shortcuts: " & ex.ToString())
+        End Try
     End Sub
 
 End Class

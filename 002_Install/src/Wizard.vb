@@ -223,14 +223,11 @@ Partial Public Class Wizard
     Public Const ZeroConfigRegistryName As String = "ZeroConfigWrapper"
     ''' <summary>
     ''' These three constants are registry value names. The matching auto-implemented properties
-    ''' below start False until code assigns them.
+    ''' are declared in Wizard.2.vb.
     ''' </summary>
     Private Const IsCTPlusRegistryName As String = "CTPlus"
     Private Const DisableAudioRepairRegistryName As String = "DisableAudioRepair"
     Private Const DisableBonjourRegistryName As String = "DisableBonjour"
-    Private Property IsCTPlus As Boolean
-    Private Property DisableAudioRepair As Boolean
-    Private Property DisableBonjour As Boolean
 
     'TOTAL_NUMSTEPS must be updated when any steps are added or removed to the script
     Private Const TOTAL_NUMSTEPS As Integer = 28

@@ -1,0 +1,163 @@
+Imports Microsoft.Win32
+Imports System.Net
+Imports System.Security.Cryptography
+
+''' <summary>
+''' The install page's runs: from the cloud, from a local folder, with an OEM vendor, the IIS page and
+''' the steps of Wizard.3.vb (jobs 6, 7, 8, 9, 10, 14).
+''' </summary>
+Public Class InstallTests
+    Inherits WizardTestBase
+
+    Private Const Bucket As String = "http://127.0.0.1:4566/lanralor-public/"
+
+    Private Function InstalledPackages() As List(Of String)
+        Return StubLog("msiexec").Where(Function(line) line.StartsWith("msiexec.exe /i ")) _
+            .Select(Function(line) Path.GetFileName(line.Split(" "c)(2).Replace("\"c, "/"c))).ToList()
+    End Function
+
+    <Fact>
+    Public Sub InstallFromTheCloudRunsEveryStepAndSkipsVerifiedDownloads()
+        Dim wiz As Wizard = StartWizard()
+        Dim svcConfig As String = wiz.InstallPath & "\LanraLorSvc.exe.config"
+        Directory.CreateDirectory(Path.GetDirectoryName(svcConfig))
+        File.WriteAllText(svcConfig, "<configuration><appSettings><add key=""LicenseKey"" value=""ABC-123"" /><add key=""ZeroConfigWrapperType"" value=""Bonjour"" /></appSettings></configuration>")
+
+        WalkToInstall(wiz)
+
+        Assert.Equal(6, wiz.PagesTC.SelectedIndex)
+        Assert.Equal("Installation Completed Successfully", wiz.CompleteStatusLbl.Text)
+        Assert.Equal(wiz.InstallProgressPB.Maximum, wiz.InstallProgressPB.Value)
+        Assert.Equal({"upgradesvc2.msi", "CasaKnxSvc.msi", "indexer.msi", "winservice.msi", "CasaSetup64.msi", "webservicex64.msi", "casawebapp.msi", "LanraLorX.msi", "Bonjour64.msi"}, InstalledPackages())
+        Assert.Contains("ABC-123", File.ReadAllText(svcConfig))
+        Assert.Contains(StubLog("netsh"), Function(line) line.Contains("localport=8735"))
+        Assert.Equal("2", Registry.GetValue(LanraLorKey, "LanraLorWebApp", Nothing))
+        Assert.Equal("1.3", Registry.GetValue(LanraLorKey, "KeypadDriverVersion", Nothing))
+        Assert.Contains("/uninstall", CStr(Registry.GetValue(UninstallKey & "LanraLor", "UninstallString", Nothing)))
+        Assert.Contains("Successfully downloaded LanraLor Windows Service setup file", InstallLog(wiz))
+        wiz.Close()
+
+        Dim second As Wizard = StartWizard()
+        WalkToInstall(second)
+        Assert.Equal("Installation Completed Successfully", second.CompleteStatusLbl.Text)
+        Assert.Contains("Latest LanraLor Multi-Room Music Server msi file already downloaded", InstallLog(second))
+    End Sub
+
+    <Fact>
+    Public Sub InstallFromALocalFolderTakesItsFilesAndFailsWithoutWinservice()
+        Dim localFolder As String = Path.Combine(Path.GetTempPath(), "lanralor-local-" & Guid.NewGuid().ToString("N"))
+        Dim seed As Process = Process.Start(New ProcessStartInfo("python3", """" & Path.Combine(Path.GetDirectoryName(StubsRun), "seed_s3.py") & """ --local """ & localFolder & """") With {.UseShellExecute = False})
+        seed.WaitForExit()
+        Try
+            Dim wiz As Wizard = StartWizard(Sub(w)
+                                                w.LocalInstall = True
+                                                w.LocalInstallPath = localFolder
+                                            End Sub)
+            WalkToInstall(wiz)
+            Assert.Equal("Installation Completed Successfully", wiz.CompleteStatusLbl.Text)
+            Assert.All(StubLog("msiexec").Where(Function(line) line.StartsWith("msiexec.exe /i ")), Sub(line) Assert.Contains(localFolder, line))
+            Assert.Equal(9, InstalledPackages().Count)
+            Assert.Contains("Found LanraLor Windows Service Setup file", InstallLog(wiz))
+            wiz.Close()
+
+            File.Delete(Path.Combine(localFolder, "winservice.msi"))
+            Dim failed As Wizard = StartWizard(Sub(w)
+                                                   w.LocalInstall = True
+                                                   w.LocalInstallPath = localFolder
+                                               End Sub)
+            WalkToInstall(failed)
+            Assert.Equal(6, failed.PagesTC.SelectedIndex)
+            Assert.Equal("Error winservice.msi files not found", failed.InstallStepLbl.Text)
+            Assert.Equal("Installation Failed", failed.CompleteStatusLbl.Text)
+        Finally
+            Directory.Delete(localFolder, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PackageNotMatchingItsMd5EndsWithDownloadError()
+        Dim client As New WebClient
+        client.UploadString(Bucket & "applications/release5/winservice.md5", "PUT", "00000000000000000000000000000000")
+        Try
+            Dim wiz As Wizard = StartWizard()
+            WalkToInstall(wiz)
+
+            Assert.Equal(6, wiz.PagesTC.SelectedIndex)
+            Assert.Equal("Error downloading setup files ... please try again later", wiz.InstallStepLbl.Text)
+            Assert.Equal("Installation Failed", wiz.CompleteStatusLbl.Text)
+            Assert.DoesNotContain("winservice.msi", InstalledPackages())
+        Finally
+            Dim md5 As String = BitConverter.ToString(MD5.Create().ComputeHash(Text.Encoding.ASCII.GetBytes("stand-in package winservice.msi"))).Replace("-", "").ToLower()
+            client.UploadString(Bucket & "applications/release5/winservice.md5", "PUT", md5)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub OemVendorFilesGoIntoTheWebApplication()
+        Dim wiz As Wizard = StartWizard(Sub(w) w.oemVendor = "Acme")
+        Dim webFolder As String = Support.HelperFunctions.GetLanraLorIISPath()
+        File.Delete(Path.Combine(webFolder, "Images", "Acme_Logo.png"))
+
+        WalkToInstall(wiz)
+
+        Assert.Equal("Installation Completed Successfully", wiz.CompleteStatusLbl.Text)
+        Dim webSettings As SortedList(Of String, String) = Support.HelperFunctions.LoadAppSettings(webFolder & "\web.config")
+        Assert.Equal("Acme", webSettings("OemVendor"))
+        Assert.True(File.Exists(Path.Combine(webFolder, "Images", "Acme_Logo.png")))
+    End Sub
+
+    <Fact>
+    Public Sub MissingIISIsEnabledOnTheIISPage()
+        Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Microsoft\InetStp", False)
+        Dim wiz As Wizard = StartWizard()
+        Dim pages As New List(Of Integer)
+        Dim onLoad As OnPageLoadEventHandler = Sub(index) pages.Add(index)
+        AddHandler Wizard.OnPageLoad, onLoad
+        Try
+            WalkToInstall(wiz)
+        Finally
+            RemoveHandler Wizard.OnPageLoad, onLoad
+        End Try
+
+        Assert.Equal({1, 2, 4, 5, 6}, pages)
+        Dim dism() As String = StubLog("dism")
+        Assert.Contains(dism, Function(line) line.EndsWith("/featurename:IIS-WebServerRole"))
+        Assert.Contains(dism, Function(line) line.EndsWith("/featurename:IIS-ASPNET45"))
+        Assert.Contains("appcmd.exe set apppool /apppool.name:DefaultAppPool /enable32BitAppOnWin64:true", StubLog("appcmd"))
+        Assert.Equal(wiz.IISInstallPB.Maximum, wiz.IISInstallPB.Value)
+        Assert.True(Support.HelperFunctions.IsLanraLorAppPoolAvailable())
+    End Sub
+
+    <Fact>
+    Public Sub MimeTypesAreAddedOnlyWhenMissing()
+        Dim wiz As Wizard = StartWizard()
+        wiz.CheckIISForJsonAndOtfMimeTypes()
+        wiz.CheckIISForJsonAndOtfMimeTypes()
+
+        Dim added = StubLog("appcmd").Where(Function(line) line.Contains(" set config ")).ToList()
+        Assert.Equal(2, added.Count)
+        Assert.Contains(".json", added(0))
+        Assert.Contains(".otf", added(1))
+    End Sub
+
+    <Fact>
+    Public Sub InstallRunsSplashtopRelayStartModeAndSavesPackageHashes()
+        Registry.LocalMachine.OpenSubKey("SOFTWARE\DordaLix\LanraLor", True).DeleteValue("Splashtop")
+        Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Splashtop Inc.\Splashtop Remote Server", "CloudComputerName", "PC-1")
+        Dim relayXml As String = My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\PubNubRelay.xml"
+        File.WriteAllText(relayXml, "<PubNubRelay><AlexaDevice id=""1"" /></PubNubRelay>")
+        Try
+            Dim wiz As Wizard = StartWizard()
+            WalkToInstall(wiz)
+
+            Assert.Contains(File.ReadAllLines(Path.Combine(StubsRun, "setup.log")), Function(line) line.StartsWith("Splashtop.exe prevercheck /s /i"))
+            Assert.Contains("sc.exe config CasaPubNubRelayService start= auto", StubLog("sc"))
+            Dim winserviceMd5 As String = CStr(Registry.GetValue(LanraLorKey, "md5_winservice", Nothing))
+            Assert.True(Support.HelperFunctions.DidVerifyFileUsingMD5Hash(My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Install\winservice.msi", winserviceMd5))
+        Finally
+            File.Delete(relayXml)
+            Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Splashtop Inc.", False)
+        End Try
+    End Sub
+
+End Class
