@@ -1,6 +1,7 @@
 Imports Microsoft.Win32
-Imports System.Net
 Imports System.Security.Cryptography
+Imports Amazon.S3
+Imports Amazon.S3.Model
 
 ''' <summary>
 ''' The install page's runs: from the cloud, from a local folder, with an OEM vendor, the IIS page and
@@ -9,11 +10,16 @@ Imports System.Security.Cryptography
 Public Class InstallTests
     Inherits WizardTestBase
 
-    Private Const Bucket As String = "http://127.0.0.1:4566/lanralor-public/"
+    Private Sub PutCloudObject(key As String, text As String)
+        Dim settings As New AmazonS3Config With {.ServiceURL = Configuration.ConfigurationManager.AppSettings("S3ServiceURL"), .ForcePathStyle = True}
+        Using client As New AmazonS3Client("test", "test", settings)
+            client.PutObject(New PutObjectRequest With {.BucketName = "lanralor-public", .Key = key, .ContentBody = text})
+        End Using
+    End Sub
 
     Private Function InstalledPackages() As List(Of String)
         Return StubLog("msiexec").Where(Function(line) line.StartsWith("msiexec.exe /i ")) _
-            .Select(Function(line) Path.GetFileName(line.Split(" "c)(2).Replace("\"c, "/"c))).ToList()
+            .Select(Function(line) Path.GetFileName(Text.RegularExpressions.Regex.Match(line, "/i (.+?\.msi) ").Groups(1).Value.Replace("\"c, "/"c))).ToList()
     End Function
 
     <Fact>
@@ -76,8 +82,7 @@ Public Class InstallTests
 
     <Fact>
     Public Sub PackageNotMatchingItsMd5EndsWithDownloadError()
-        Dim client As New WebClient
-        client.UploadString(Bucket & "applications/release5/winservice.md5", "PUT", "00000000000000000000000000000000")
+        PutCloudObject("applications/release5/winservice.md5", "00000000000000000000000000000000")
         Try
             Dim wiz As Wizard = StartWizard()
             WalkToInstall(wiz)
@@ -87,8 +92,8 @@ Public Class InstallTests
             Assert.Equal("Installation Failed", wiz.CompleteStatusLbl.Text)
             Assert.DoesNotContain("winservice.msi", InstalledPackages())
         Finally
-            Dim md5 As String = BitConverter.ToString(MD5.Create().ComputeHash(Text.Encoding.ASCII.GetBytes("stand-in package winservice.msi"))).Replace("-", "").ToLower()
-            client.UploadString(Bucket & "applications/release5/winservice.md5", "PUT", md5)
+            Dim hash As String = BitConverter.ToString(MD5.Create().ComputeHash(Text.Encoding.ASCII.GetBytes("stand-in package winservice.msi"))).Replace("-", "").ToLower()
+            PutCloudObject("applications/release5/winservice.md5", hash)
         End Try
     End Sub
 

@@ -86,6 +86,10 @@ Public Class WizardTests
             Assert.False(wiz.CancelCMD.Visible)
 
             wiz.ViewLogCmd.PerformClick()
+            For wait As Integer = 1 To 50
+                If StubLog("notepad").Length > 0 Then Exit For
+                Threading.Thread.Sleep(100)
+            Next
             Assert.Contains(wiz.logFilePath, StubLog("notepad").Single())
 
             wiz.FinishCMD.PerformClick()
