@@ -31,7 +31,7 @@ Public Class CloudStorage
         ' The S3ServiceURL setting of the app's .config, when present, points the client at another endpoint.
         Dim serviceURL As String = System.Configuration.ConfigurationManager.AppSettings("S3ServiceURL")
         If serviceURL IsNot Nothing Then
-            _client = CType(AWSClientFactory.CreateAmazonS3Client(_accessKeyID, _secretAccessKeyID, New AmazonS3Config With {.ServiceURL = serviceURL, .ForcePathStyle = True}), AmazonS3Client)
+            _client = CType(AWSClientFactory.CreateAmazonS3Client(_accessKeyID, _secretAccessKeyID, New AmazonS3Config With {.ServiceURL = serviceURL, .ForcePathStyle = True, .SignatureVersion = "4"}), AmazonS3Client)
             Return
         End If
         _client = CType(AWSClientFactory.CreateAmazonS3Client(_accessKeyID, _secretAccessKeyID), AmazonS3Client)

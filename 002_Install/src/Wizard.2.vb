@@ -261,6 +261,10 @@ Partial Public Class Wizard
       WizPages.Add(New WizPage(PagesTC.TabPages(index), index))
     Next
 
+    DomainNameTB.Text = Environment.MachineName
+    UserNameTB.Text = Environment.UserName
+    LogonStatusLbl.Text = ""
+
     TranslationSvcMgr = New Languages.TranslationSvc
     For Each code As String In TranslationSvcMgr.LanguageCodes
       LanguageCB.Items.Add(TranslationSvcMgr.GetLanguageName(code))
@@ -268,9 +272,6 @@ Partial Public Class Wizard
     LanguageCB.DropDownStyle = ComboBoxStyle.DropDownList
     LanguageCB.SelectedIndex = TranslationSvcMgr.LanguageCodes.IndexOf(Languages.TranslationSvc.CurrentLanguage)
 
-    DomainNameTB.Text = Environment.MachineName
-    UserNameTB.Text = Environment.UserName
-    LogonStatusLbl.Text = ""
     WelcomeInstallLbl.Visible = Not UninstallOnly
     WelcomeUninstallLbl.Visible = UninstallOnly
 
@@ -438,7 +439,8 @@ Partial Public Class Wizard
   ''' </summary>
   Private Sub ApplyLanguage(ByVal parent As Control)
     For Each child As Control In parent.Controls
-      If TypeOf child Is Label OrElse TypeOf child Is ButtonBase Then
+      'the title and subtitle follow the page shown
+      If (TypeOf child Is Label OrElse TypeOf child Is ButtonBase) AndAlso child IsNot TitleLbl AndAlso child IsNot SubtitleLbl Then
         If Not _defaultTexts.ContainsKey(child) Then _defaultTexts(child) = child.Text
         child.Text = Languages.TranslationSvc.GetString(child.Name, _defaultTexts(child))
       End If

@@ -857,16 +857,15 @@ Partial Public Class Wizard
     Private Const UninstallEntryKey As String = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall\LanraLor"
 
     ''' <summary>
-    ''' Copies this installer into the install folder and registers it as the uninstall entry, which
-    ''' starts it in uninstall mode.
+    ''' Copies this installer with its files into the install folder and registers it as the uninstall
+    ''' entry, which starts it in uninstall mode.
     ''' </summary>
     Public Sub CreateUninstallApp()
         Try
-            Dim uninstallExe As String = InstallPath & "\Install.exe"
-            Directory.CreateDirectory(InstallPath)
-            If Not String.Equals(Path.GetFullPath(Windows.Forms.Application.ExecutablePath), Path.GetFullPath(uninstallExe), StringComparison.OrdinalIgnoreCase) Then
-                File.Copy(Windows.Forms.Application.ExecutablePath, uninstallExe, True)
-                If File.Exists(Windows.Forms.Application.ExecutablePath & ".config") Then File.Copy(Windows.Forms.Application.ExecutablePath & ".config", uninstallExe & ".config", True)
+            Dim uninstallFolder As String = InstallPath & "\Install"
+            Dim uninstallExe As String = uninstallFolder & "\" & Path.GetFileName(Windows.Forms.Application.ExecutablePath)
+            If Not String.Equals(Path.GetFullPath(Windows.Forms.Application.StartupPath), Path.GetFullPath(uninstallFolder), StringComparison.OrdinalIgnoreCase) Then
+                My.Computer.FileSystem.CopyDirectory(Windows.Forms.Application.StartupPath, uninstallFolder, True)
             End If
             HelperFunctions.SaveSoftwareRegistryKeyValue(UninstallEntryKey, "DisplayName", "LanraLor")
             HelperFunctions.SaveSoftwareRegistryKeyValue(UninstallEntryKey, "DisplayVersion", Windows.Forms.Application.ProductVersion)

@@ -12,6 +12,7 @@ Public Class LanguageTests
 
             Assert.Equal("Weiter", wiz.NextCMD.Text)
             Assert.Equal("Willkommen", wiz.TitleLbl.Text)
+            Assert.Equal("LanraLor Install v5", wiz.SubtitleLbl.Text)
             Assert.Equal("Installation fehlgeschlagen", Languages.TranslationSvc.GetString("INS_InstallFailed", "Installation Failed"))
             Assert.Equal("Uninstalling SqueezeBox", Languages.TranslationSvc.GetString("INS_UninstallSqueezeBox", "Uninstalling SqueezeBox"))
 
