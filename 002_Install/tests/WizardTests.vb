@@ -1,7 +1,8 @@
 Imports Microsoft.Win32
 
 ''' <summary>
-''' The wizard's start, pages, buttons and events (jobs 1, 3, 11, 12, 13).
+''' The wizard's start, pages, buttons and events (jobs 1, 3, 11, 12, 13); Cancel's question is answered
+''' Yes by a timer that runs inside the question's modal loop.
 ''' </summary>
 Public Class WizardTests
     Inherits WizardTestBase
@@ -98,6 +99,33 @@ Public Class WizardTests
         Finally
             RemoveHandler Wizard.OnPageLoad, onLoad
             RemoveHandler Wizard.OnFinish, onFinish
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CancelAsksAndClosesOnYes()
+        Dim cancelled As New List(Of Integer)
+        Dim onCancel As OnCancelEventHandler = Sub(index) cancelled.Add(index)
+        AddHandler Wizard.OnCancel, onCancel
+        Dim answer As New Timer With {.Interval = 200}
+        AddHandler answer.Tick, Sub()
+                                    For Each dialog As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) TypeOf f IsNot Wizard).ToList()
+                                        dialog.DialogResult = DialogResult.Yes
+                                    Next
+                                End Sub
+        Try
+            Dim wiz As Wizard = StartWizard()
+            wiz.NextCMD.PerformClick()
+            answer.Start()
+            wiz.CancelCMD.PerformClick()
+            answer.Stop()
+
+            Assert.True(wiz.IsDisposed)
+            Assert.Equal({1}, cancelled)
+            Assert.Contains("Installation cancelled", File.ReadAllText(wiz.logFilePath))
+        Finally
+            RemoveHandler Wizard.OnCancel, onCancel
+            answer.Dispose()
         End Try
     End Sub
 
