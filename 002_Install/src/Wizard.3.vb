@@ -601,10 +601,7 @@ Partial Public Class Wizard
     ''' Runs fileName with arguments and waits up to timeoutSeconds; True when it exits with 0.
     ''' </summary>
     Public Function RunCmd(ByVal fileName As String, ByVal arguments As String, ByVal timeoutSeconds As Integer) As Boolean
-        Trace.WriteLine("Run: " & fileName & " " & arguments)
-        Dim exitCode As Integer = HelperFunctions.RunProcess(fileName, arguments, timeoutSeconds)
-        If exitCode <> 0 Then Trace.WriteLine(fileName & " exited with " & exitCode)
-        Return exitCode = 0
+        Return HelperFunctions.RunProcess(fileName, arguments, timeoutSeconds) = 0
     End Function
 
     ''' <summary>
@@ -630,7 +627,6 @@ Partial Public Class Wizard
     ''' (3010: success, restart required).
     ''' </summary>
     Public Function RunMSIExec(ByVal processStep As ProcessStepEnum, ByVal arguments As String) As Boolean
-        Trace.WriteLine("msiexec " & arguments)
         Dim msiexecRun As Task(Of Integer) = Task.Run(Function() HelperFunctions.RunProcess("msiexec.exe", arguments, 1800))
         Dim percent As Integer = 0
         While Not msiexecRun.Wait(100)
@@ -638,7 +634,6 @@ Partial Public Class Wizard
             ProgressBarUpdate(processStep, percent)
         End While
         ProgressBarUpdate(processStep, 100)
-        Trace.WriteLine("msiexec exited with " & msiexecRun.Result)
         Return msiexecRun.Result = 0 OrElse msiexecRun.Result = 3010
     End Function
 

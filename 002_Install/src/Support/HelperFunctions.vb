@@ -29,23 +29,24 @@ Namespace Support
         End Function
 
         Public Shared Function IsWindowsVistaOrGreater() As Boolean
-            Dim osVersion As Version = WindowsVersion()
-            Return osVersion IsNot Nothing AndAlso osVersion >= New Version(6, 0)
+            Return IsWindowsVersionAtLeast(6, 0)
         End Function
 
         Public Shared Function IsWindows7OrGreater() As Boolean
-            Dim osVersion As Version = WindowsVersion()
-            Return osVersion IsNot Nothing AndAlso osVersion >= New Version(6, 1)
+            Return IsWindowsVersionAtLeast(6, 1)
         End Function
 
         Public Shared Function IsWindows8OrGreater() As Boolean
-            Dim osVersion As Version = WindowsVersion()
-            Return osVersion IsNot Nothing AndAlso osVersion >= New Version(6, 2)
+            Return IsWindowsVersionAtLeast(6, 2)
         End Function
 
         Public Shared Function IsWindows10OrGreater() As Boolean
+            Return IsWindowsVersionAtLeast(10, 0)
+        End Function
+
+        Private Shared Function IsWindowsVersionAtLeast(ByVal major As Integer, ByVal minor As Integer) As Boolean
             Dim osVersion As Version = WindowsVersion()
-            Return osVersion IsNot Nothing AndAlso osVersion >= New Version(10, 0)
+            Return osVersion IsNot Nothing AndAlso osVersion >= New Version(major, minor)
         End Function
 
         Public Shared Function IsWinServer2003() As Boolean
