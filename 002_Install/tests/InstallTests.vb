@@ -134,6 +134,27 @@ Public Class InstallTests
     End Sub
 
     <Fact>
+    Public Sub IISFeaturesThatCannotBeEnabledAreListedAndFinishCloses()
+        Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Microsoft\InetStp", False)
+        Dim searchPath As String = Environment.GetEnvironmentVariable("PATH")
+        Dim wiz As Wizard = StartWizard()
+        'without the stand-ins' folder on PATH there is no dism to enable anything
+        Environment.SetEnvironmentVariable("PATH", String.Join(":", searchPath.Split(":"c).Where(Function(folder) Not folder.EndsWith("stubs/bin"))))
+        Try
+            WalkToInstall(wiz)
+        Finally
+            Environment.SetEnvironmentVariable("PATH", searchPath)
+        End Try
+
+        Assert.Equal(7, wiz.PagesTC.SelectedIndex)
+        Assert.Contains("IIS-WebServerRole", wiz.MissingComponentsRTB.Lines)
+        Assert.Contains("IIS-ASPNET45", wiz.MissingComponentsRTB.Lines)
+        Assert.Empty(StubLog("msiexec"))
+        wiz.FinishCMD.PerformClick()
+        Assert.True(wiz.IsDisposed)
+    End Sub
+
+    <Fact>
     Public Sub MimeTypesAreAddedOnlyWhenMissing()
         Dim wiz As Wizard = StartWizard()
         wiz.CheckIISForJsonAndOtfMimeTypes()
