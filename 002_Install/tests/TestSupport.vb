@@ -66,6 +66,7 @@ Public MustInherit Class WizardTestBase
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        File.Delete(Path.Combine(StubsRun, "ntp_offset"))
         For Each wiz As Wizard In _wizards
             If Not wiz.IsDisposed Then wiz.Close()
         Next
