@@ -6,9 +6,7 @@ Public Class AccountAndTimeTests
 
     Private Function StartOnAccountPage() As Wizard
         Dim wiz As Wizard = StartWizard()
-        wiz.NextCMD.PerformClick()
-        wiz.AgreementCB.Checked = True
-        wiz.NextCMD.PerformClick()
+        WalkToAccountPage(wiz)
         Return wiz
     End Function
 

@@ -44,13 +44,19 @@ Public MustInherit Class WizardTestBase
     End Function
 
     ''' <summary>
-    ''' Clicks from Welcome through the licence and account pages; the wizard then checks the
-    ''' clock and IIS and runs the install.
+    ''' Clicks from Welcome through the licence page to the account page.
     ''' </summary>
-    Protected Sub WalkToInstall(wiz As Wizard)
+    Protected Sub WalkToAccountPage(wiz As Wizard)
         wiz.NextCMD.PerformClick()
         wiz.AgreementCB.Checked = True
         wiz.NextCMD.PerformClick()
+    End Sub
+
+    ''' <summary>
+    ''' Clicks on past the account page; the wizard then checks the clock and IIS and runs the install.
+    ''' </summary>
+    Protected Sub WalkToInstall(wiz As Wizard)
+        WalkToAccountPage(wiz)
         wiz.NextCMD.PerformClick()
     End Sub
 
