@@ -228,7 +228,7 @@ Partial Public Class Wizard
                         Call Application.DoEvents()
 
                         Trace.WriteLine("Downloading: lanralor-public:" & cloudFilesPrefix & "/upgradesvc2.msi")
-                        If DownloadFileFromCloud(BucketName, cloudFilesPrefix + "/upgradesvc2.msi", casaUpgradeSvcSetupFile) AndAlso Support.HelperFunctions.DidVerifyFileUsingMD5Hash(casaUpgradeSvcSetupFile, downloadLanraLorUpgradeMD5Hash) Then
+                        If DownloadFileFromCloud(BucketName, cloudFilesPrefix + "/upgradesvc2.msi", casaUpgradeSvcSetupFile) Then
                             Trace.WriteLine("Successfully downloaded LanraLor Upgrade Service setup file")
                         Else
                             InstallStepLbl.Text = Languages.TranslationSvc.GetString("INS_ErrorDownloadingSetupFiles", "Error downloading setup files ... please try again later")
@@ -267,7 +267,7 @@ Partial Public Class Wizard
                     Call Application.DoEvents()
                     Trace.WriteLine("Downloading: lanralor-public:" & cloudSharedPrefix + "/vcredist_x86.exe")
 
-                    If DownloadFileFromCloud(BucketName, cloudSharedPrefix + "/vcredist_x86.exe", vc2005SetupFile) AndAlso Support.HelperFunctions.DidVerifyFileUsingMD5Hash(vc2005SetupFile, vc2005MD5Hash) Then
+                    If DownloadFileFromCloud(BucketName, cloudSharedPrefix + "/vcredist_x86.exe", vc2005SetupFile) Then
                         Trace.WriteLine("Successfully downloaded VC++ x86 library")
 
                     Else
@@ -304,7 +304,7 @@ Partial Public Class Wizard
                     Call Application.DoEvents()
                     Trace.WriteLine("Downloading: lanralor-public:" & cloudSharedPrefix + "/vcredist_x86_2010.exe")
 
-                    If DownloadFileFromCloud(BucketName, cloudSharedPrefix + "/vcredist_x86_2010.exe", vc2010SetupFile) AndAlso Support.HelperFunctions.DidVerifyFileUsingMD5Hash(vc2010SetupFile, vc2010MD5Hash) Then
+                    If DownloadFileFromCloud(BucketName, cloudSharedPrefix + "/vcredist_x86_2010.exe", vc2010SetupFile) Then
                         Trace.WriteLine("Successfully downloaded VC++ 2010 library")
 
                     Else
@@ -343,7 +343,7 @@ Partial Public Class Wizard
                     Call Application.DoEvents()
                     Trace.WriteLine("Downloading: lanralor-public:" & cloudSharedPrefix + "/vcredist_x86_2022.exe")
 
-                    If DownloadFileFromCloud(BucketName, cloudSharedPrefix + "/vcredist_x86_2022.exe", vc2015SetupFile) AndAlso Support.HelperFunctions.DidVerifyFileUsingMD5Hash(vc2015SetupFile, vc2022MD5Hash) Then
+                    If DownloadFileFromCloud(BucketName, cloudSharedPrefix + "/vcredist_x86_2022.exe", vc2015SetupFile) Then
                         Trace.WriteLine("Successfully downloaded VC++ 2015-2022 library")
 
                     Else
@@ -393,7 +393,7 @@ Partial Public Class Wizard
                         Call Application.DoEvents()
 
                         Trace.WriteLine("Downloading: lanralor-public:" & cloudFilesPrefix + "/winservice.msi")
-                        If DownloadFileFromCloud(BucketName, cloudFilesPrefix + "/winservice.msi", casaServiceSetupFile) AndAlso Support.HelperFunctions.DidVerifyFileUsingMD5Hash(casaServiceSetupFile, downloadCasaServiceMD5Hash) Then
+                        If DownloadFileFromCloud(BucketName, cloudFilesPrefix + "/winservice.msi", casaServiceSetupFile) Then
                             Trace.WriteLine("Successfully downloaded LanraLor Windows Service setup file")
                         Else
 
@@ -445,7 +445,7 @@ Partial Public Class Wizard
                             Call Application.DoEvents()
 
                             Trace.WriteLine("Downloading: lanralor-public:" & cloudFilesPrefix + "/indexer.msi")
-                            If DownloadFileFromCloud(BucketName, cloudFilesPrefix + "/indexer.msi", casaIndexerSetupFile) AndAlso Support.HelperFunctions.DidVerifyFileUsingMD5Hash(casaIndexerSetupFile, downloadCasaIndexerMD5Hash) Then
+                            If DownloadFileFromCloud(BucketName, cloudFilesPrefix + "/indexer.msi", casaIndexerSetupFile) Then
                                 Trace.WriteLine("Successfully downloaded LanraLor Indexer Service setup file")
                             Else
 
@@ -499,7 +499,7 @@ Partial Public Class Wizard
                             Call Application.DoEvents()
 
                             Trace.WriteLine("Downloading: lanralor-public:" & cloudFilesPrefix + "/CasaKnxSvc.msi")
-                            If DownloadFileFromCloud(BucketName, cloudFilesPrefix + "/CasaKnxSvc.msi", casaKnxSetupFile) AndAlso Support.HelperFunctions.DidVerifyFileUsingMD5Hash(casaKnxSetupFile, downloadKNXMD5Hash) Then
+                            If DownloadFileFromCloud(BucketName, cloudFilesPrefix + "/CasaKnxSvc.msi", casaKnxSetupFile) Then
                                 Trace.WriteLine("Successfully downloaded KNX Driver for LanraLor setup file")
                             Else
 
@@ -551,7 +551,7 @@ Partial Public Class Wizard
                             Call Application.DoEvents()
 
                             Trace.WriteLine("Downloading: lanralor-public:" & cloudFilesPrefix + "/CasaDev.msi")
-                            If DownloadFileFromCloud(BucketName, cloudFilesPrefix + "/CasaDev.msi", casaDevToolSetupFile) AndAlso Support.HelperFunctions.DidVerifyFileUsingMD5Hash(casaDevToolSetupFile, Md5HashCasaDev) Then
+                            If DownloadFileFromCloud(BucketName, cloudFilesPrefix + "/CasaDev.msi", casaDevToolSetupFile) Then
 
                                 Trace.WriteLine("Successfully downloaded CasaDev Setup file")
                             Else
@@ -641,7 +641,7 @@ Partial Public Class Wizard
                             Call Application.DoEvents()
 
                             Trace.WriteLine("Downloading: lanralor-public:" & cloudFilesPrefix + "/" & bonjourPlatformType)
-                            If DownloadFileFromCloud(BucketName, cloudFilesPrefix + "/" + bonjourPlatformType, bonjourInstallFile) AndAlso Support.HelperFunctions.DidVerifyFileUsingMD5Hash(bonjourInstallFile, Md5HashBonjour) Then
+                            If DownloadFileFromCloud(BucketName, cloudFilesPrefix + "/" + bonjourPlatformType, bonjourInstallFile) Then
                                 Trace.WriteLine("Successfully downloaded Bonjour installation file")
                             Else
 
@@ -705,7 +705,7 @@ Partial Public Class Wizard
                         Call Application.DoEvents()
 
                         Trace.WriteLine("Downloading: lanralor-public:" & cloudFilesPrefix + "/" & casaWebAppServiceSetupFileName)
-                        If DownloadFileFromCloud(BucketName, cloudFilesPrefix + "/" + casaWebAppServiceSetupFileName, casaWebAppFile) AndAlso Support.HelperFunctions.DidVerifyFileUsingMD5Hash(casaWebAppFile, casaWebAppServiceSetupMD5Hash) Then
+                        If DownloadFileFromCloud(BucketName, cloudFilesPrefix + "/" + casaWebAppServiceSetupFileName, casaWebAppFile) Then
                             Trace.WriteLine("Successfully downloaded LanraLor Web Application file")
 
                         Else
@@ -764,7 +764,7 @@ Partial Public Class Wizard
                         Call Application.DoEvents()
 
                         Trace.WriteLine("Downloading: lanralor-public:" & cloudFilesPrefix + "/" & casaWebAppOnlyFileName)
-                        If DownloadFileFromCloud(BucketName, cloudFilesPrefix + "/" + casaWebAppOnlyFileName, casaWebAppOnlyFile) AndAlso Support.HelperFunctions.DidVerifyFileUsingMD5Hash(casaWebAppOnlyFile, casaWebAppOnlyMD5Hash) Then
+                        If DownloadFileFromCloud(BucketName, cloudFilesPrefix + "/" + casaWebAppOnlyFileName, casaWebAppOnlyFile) Then
                             Trace.WriteLine("Successfully downloaded LanraLor Single Page Web Application file")
 
                         Else
@@ -813,7 +813,7 @@ Partial Public Class Wizard
                         Call Application.DoEvents()
 
                         Trace.WriteLine("Downloading: lanralor-public:" & cloudFilesPrefix + "/" & lanraLorXFileName)
-                        If DownloadFileFromCloud(BucketName, cloudFilesPrefix + "/" + lanraLorXFileName, lanraLorXWebAppFile) AndAlso Support.HelperFunctions.DidVerifyFileUsingMD5Hash(lanraLorXWebAppFile, lanraLorXMD5Hash) Then
+                        If DownloadFileFromCloud(BucketName, cloudFilesPrefix + "/" + lanraLorXFileName, lanraLorXWebAppFile) Then
                             Trace.WriteLine("Successfully downloaded LanraLorX Web Application file")
 
                         Else
@@ -873,7 +873,7 @@ Partial Public Class Wizard
                         Call Application.DoEvents()
 
                         Trace.WriteLine("Downloading: lanralor-public:" & cloudFilesPrefix + "/" & casaWebSetupFileName)
-                        If DownloadFileFromCloud(BucketName, cloudFilesPrefix + "/" + casaWebSetupFileName, casaWebSetupFile) AndAlso Support.HelperFunctions.DidVerifyFileUsingMD5Hash(casaWebSetupFile, casaWebSetupMD5Hash) Then
+                        If DownloadFileFromCloud(BucketName, cloudFilesPrefix + "/" + casaWebSetupFileName, casaWebSetupFile) Then
                             Trace.WriteLine("Successfully downloaded LanraLor Web Setup file")
 
                         Else
