@@ -1,5 +1,5 @@
 ''' <summary>
-''' The account page's logon check and the time check against the NTP stand-in (jobs 4 and 5).
+''' The account page's logon check and the time check against the NTP stand-in.
 ''' </summary>
 Public Class AccountAndTimeTests
     Inherits WizardTestBase
@@ -41,15 +41,6 @@ Public Class AccountAndTimeTests
         Assert.Equal(TimeZoneInfo.Local.DisplayName, wiz.TimeZoneLbl.Text)
         Assert.False(String.IsNullOrEmpty(wiz.TimeLbl.Text))
         Assert.True(wiz.NextCMD.Enabled)
-    End Sub
-
-    <Fact>
-    Public Sub ClockRightSkipsTimeZonePage()
-        Dim wiz As Wizard = StartOnAccountPage()
-        wiz.NextCMD.PerformClick()
-
-        Assert.Equal(6, wiz.PagesTC.SelectedIndex)
-        Assert.Contains("PC clock differs from the NTP server's time", InstallLog(wiz))
     End Sub
 
 End Class

@@ -1,7 +1,7 @@
 Imports LanraLor.CloudStorage
 
 ''' <summary>
-''' CloudStorage against the S3 stand-in (job 15).
+''' CloudStorage against the S3 stand-in.
 ''' </summary>
 Public Class CloudStorageTests
 

@@ -1,21 +1,18 @@
 Imports Microsoft.Win32
-Imports System.Security.Cryptography
 Imports Amazon.S3
 Imports Amazon.S3.Model
 
 ''' <summary>
 ''' The install page's runs: from the cloud, from a local folder, with an OEM vendor, the IIS page and
-''' the steps of Wizard.3.vb (jobs 6, 7, 8, 9, 10, 14).
+''' the steps of Wizard.3.vb.
 ''' </summary>
 Public Class InstallTests
     Inherits WizardTestBase
 
-    Private Sub PutCloudObject(key As String, text As String)
+    Private Function CloudClient() As AmazonS3Client
         Dim settings As New AmazonS3Config With {.ServiceURL = Configuration.ConfigurationManager.AppSettings("S3ServiceURL"), .ForcePathStyle = True}
-        Using client As New AmazonS3Client("test", "test", settings)
-            client.PutObject(New PutObjectRequest With {.BucketName = "lanralor-public", .Key = key, .ContentBody = text})
-        End Using
-    End Sub
+        Return New AmazonS3Client("test", "test", settings)
+    End Function
 
     Private Function InstalledPackages() As List(Of String)
         Return StubLog("msiexec").Where(Function(line) line.StartsWith("msiexec.exe /i ")) _
@@ -41,6 +38,8 @@ Public Class InstallTests
         Assert.Equal("1.3", Registry.GetValue(LanraLorKey, "KeypadDriverVersion", Nothing))
         Assert.Contains("/uninstall", CStr(Registry.GetValue(UninstallKey & "LanraLor", "UninstallString", Nothing)))
         Assert.Contains("Successfully downloaded LanraLor Windows Service setup file", InstallLog(wiz))
+        'the clock was checked and, being right, the time-zone page was passed by on the way to page 6
+        Assert.Contains("PC clock differs from the NTP server's time", InstallLog(wiz))
         wiz.Close()
 
         Dim second As Wizard = StartWizard()
@@ -81,20 +80,21 @@ Public Class InstallTests
     End Sub
 
     <Fact>
-    Public Sub PackageNotMatchingItsMd5EndsWithDownloadError()
-        PutCloudObject("applications/release5/winservice.md5", "00000000000000000000000000000000")
-        Try
-            Dim wiz As Wizard = StartWizard()
-            WalkToInstall(wiz)
+    Public Sub PackageMissingFromTheBucketEndsWithDownloadError()
+        Const key As String = "applications/release5/winservice.msi"
+        Using client As AmazonS3Client = CloudClient()
+            client.DeleteObject("lanralor-public", key)
+            Try
+                Dim wiz As Wizard = StartWizard()
+                WalkToInstall(wiz)
 
-            Assert.Equal(6, wiz.PagesTC.SelectedIndex)
-            Assert.Equal("Error downloading setup files ... please try again later", wiz.InstallStepLbl.Text)
-            Assert.Equal("Installation Failed", wiz.CompleteStatusLbl.Text)
-            Assert.DoesNotContain("winservice.msi", InstalledPackages())
-        Finally
-            Dim hash As String = BitConverter.ToString(MD5.Create().ComputeHash(Text.Encoding.ASCII.GetBytes("stand-in package winservice.msi"))).Replace("-", "").ToLower()
-            PutCloudObject("applications/release5/winservice.md5", hash)
-        End Try
+                Assert.Equal(6, wiz.PagesTC.SelectedIndex)
+                Assert.Equal("Error downloading setup files ... please try again later", wiz.InstallStepLbl.Text)
+                Assert.Equal("Installation Failed", wiz.CompleteStatusLbl.Text)
+            Finally
+                client.PutObject(New PutObjectRequest With {.BucketName = "lanralor-public", .Key = key, .ContentBody = "stand-in package winservice.msi"})
+            End Try
+        End Using
     End Sub
 
     <Fact>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Choosing a language re-labels the wizard and GetString answers in it (job 2).
+''' Choosing a language re-labels the wizard and GetString answers in it.
 ''' </summary>
 Public Class LanguageTests
     Inherits WizardTestBase

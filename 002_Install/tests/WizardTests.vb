@@ -1,7 +1,7 @@
 Imports Microsoft.Win32
 
 ''' <summary>
-''' The wizard's start, pages, buttons and events (jobs 1, 3, 11, 12, 13); Cancel's question is answered
+''' The wizard's start, pages, buttons and events; Cancel's question is answered
 ''' Yes by a timer that runs inside the question's modal loop.
 ''' </summary>
 Public Class WizardTests
