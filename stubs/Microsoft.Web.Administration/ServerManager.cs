@@ -49,6 +49,12 @@ namespace Microsoft.Web.Administration
             }
             return e;
         }
+
+        // The child element whose key attribute matches value, ignoring case as IIS does; null when absent.
+        internal static XElement Find(XElement parent, string child, string key, string value)
+        {
+            return parent.Elements(child).FirstOrDefault(e => String.Equals((string)e.Attribute(key), value, StringComparison.OrdinalIgnoreCase));
+        }
     }
 
     public class ApplicationPoolCollection : IEnumerable<ApplicationPool>
@@ -110,7 +116,7 @@ namespace Microsoft.Web.Administration
         {
             get
             {
-                XElement e = element.Elements("site").FirstOrDefault(s => String.Equals((string)s.Attribute("name"), name, StringComparison.OrdinalIgnoreCase));
+                XElement e = ServerManager.Find(element, "site", "name", name);
                 return e == null ? null : new Site(e);
             }
         }
@@ -133,7 +139,7 @@ namespace Microsoft.Web.Administration
         {
             get
             {
-                XElement e = element.Elements("application").FirstOrDefault(a => String.Equals((string)a.Attribute("path"), path, StringComparison.OrdinalIgnoreCase));
+                XElement e = ServerManager.Find(element, "application", "path", path);
                 return e == null ? null : new Application(e);
             }
         }
@@ -157,7 +163,7 @@ namespace Microsoft.Web.Administration
         {
             get
             {
-                XElement e = element.Elements("virtualDirectory").FirstOrDefault(v => String.Equals((string)v.Attribute("path"), path, StringComparison.OrdinalIgnoreCase));
+                XElement e = ServerManager.Find(element, "virtualDirectory", "path", path);
                 return e == null ? null : new VirtualDirectory(e);
             }
         }
