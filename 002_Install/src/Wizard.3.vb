@@ -661,15 +661,7 @@ Partial Public Class Wizard
     End Sub
 
     Public Sub KillProcess(ByVal processName As String)
-        For Each proc As Process In Process.GetProcessesByName(processName)
-            Try
-                proc.Kill()
-                proc.WaitForExit(10000)
-                Trace.WriteLine("Stopped process " & processName)
-            Catch ex As Exception
-                Trace.WriteLine("Unable to stop process " & processName & ": " & ex.Message)
-            End Try
-        Next
+        HelperFunctions.KillProcesses(processName)
     End Sub
 
     '------------------------------------------------------------------------------------------
@@ -752,12 +744,12 @@ Partial Public Class Wizard
     ''' </summary>
     Public Sub RunVCRedistAndRegDll(ByVal installFolder As String)
         Dim folder As String = If(LocalInstall, LocalInstallPath, installFolder)
-        Dim vcLibsInstalled As Boolean = VCLibsVersion.Equals(HelperFunctions.GetSoftwareRegistryKeyValue("HKEY_LOCAL_MACHINE\SOFTWARE\DordaLix\LanraLor", VCLibsVersionKeyName))
+        Dim vcLibsInstalled As Boolean = VCLibsVersion.Equals(HelperFunctions.GetSoftwareRegistryKeyValue(LanraLorRegistryKey, VCLibsVersionKeyName))
         For Each setup As String() In {New String() {"vcredist_x86.exe", "/q"}, New String() {"vcredist_x86_2010.exe", "/q /norestart"}, New String() {"vcredist_x86_2022.exe", "/install /quiet /norestart"}}
             Dim setupFile As String = folder & "\" & setup(0)
             If setup(0) = "vcredist_x86_2022.exe" AndAlso vcLibsInstalled Then Continue For
             If File.Exists(setupFile) AndAlso RunCmd(setupFile, setup(1), 600) AndAlso setup(0) = "vcredist_x86_2022.exe" Then
-                HelperFunctions.SaveSoftwareRegistryKeyValue("HKEY_LOCAL_MACHINE\SOFTWARE\DordaLix\LanraLor", VCLibsVersionKeyName, VCLibsVersion)
+                HelperFunctions.SaveSoftwareRegistryKeyValue(LanraLorRegistryKey, VCLibsVersionKeyName, VCLibsVersion)
             End If
         Next
         RunCmd("regsvr32.exe", "/s atl.dll", 60)

@@ -224,19 +224,24 @@ Namespace Support
         Public Shared Function StopService(ByVal serviceName As String, ByVal exeName As String) As Boolean
             Dim exitCode As Integer = RunProcess("sc.exe", "stop """ & serviceName & """", 60)
             Dim stopped As Boolean = (exitCode = 0 OrElse exitCode = 1060 OrElse exitCode = 1062)
-            If exeName IsNot Nothing Then
-                For Each running As Process In Process.GetProcessesByName(Path.GetFileNameWithoutExtension(exeName))
-                    Try
-                        running.Kill()
-                        running.WaitForExit(10000)
-                        Trace.WriteLine("Killed " & exeName & " (pid " & running.Id & ")")
-                    Catch ex As Exception
-                        Trace.WriteLine("Unable to kill " & exeName & ": " & ex.ToString())
-                        stopped = False
-                    End Try
-                Next
-            End If
+            If exeName IsNot Nothing AndAlso Not KillProcesses(Path.GetFileNameWithoutExtension(exeName)) Then stopped = False
             Return stopped
+        End Function
+
+        ' Kills every running process of that name (without .exe); False when one of them could not be killed.
+        Public Shared Function KillProcesses(ByVal processName As String) As Boolean
+            Dim allKilled As Boolean = True
+            For Each running As Process In Process.GetProcessesByName(processName)
+                Try
+                    running.Kill()
+                    running.WaitForExit(10000)
+                    Trace.WriteLine("Killed " & processName & " (pid " & running.Id & ")")
+                Catch ex As Exception
+                    Trace.WriteLine("Unable to kill " & processName & ": " & ex.ToString())
+                    allKilled = False
+                End Try
+            Next
+            Return allKilled
         End Function
 
         Public Shared Function StopServices(ByVal disableBonjour As Boolean) As Boolean
