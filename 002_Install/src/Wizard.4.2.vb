@@ -146,22 +146,22 @@ Partial Public Class Wizard
                     If LocalInstall = True Then
 
                         If File.Exists(LocalInstallPath & "\OEM.xml") Then
-                            OemSetupFile = LocalInstallPath & oemVendor & "\OEM.xml"
+                            OemSetupFile = LocalInstallPath & "\OEM.xml"
                             Trace.WriteLine("Found LanraLor OEM custom setup file")
                         End If
 
-                        If File.Exists(LocalInstallPath & oemVendor & "_Watermark.png") Then
-                            OemImage = LocalInstallPath & oemVendor & "_Watermark.png"
+                        If File.Exists(LocalInstallPath & "\" & oemVendor & "_Watermark.png") Then
+                            OemImage = LocalInstallPath & "\" & oemVendor & "_Watermark.png"
                             Trace.WriteLine("Found LanraLor OEM custom setup watermark file")
                         End If
 
-                        If File.Exists(LocalInstallPath & oemVendor & "_Logo.png") Then
-                            OemLogoImage = LocalInstallPath & oemVendor & "_Logo.png"
+                        If File.Exists(LocalInstallPath & "\" & oemVendor & "_Logo.png") Then
+                            OemLogoImage = LocalInstallPath & "\" & oemVendor & "_Logo.png"
                             Trace.WriteLine("Found LanraLor OEM custom setup logo file")
                         End If
 
-                        If File.Exists(LocalInstallPath & oemVendor & "_Background.jpg") Then
-                            OemBackground = LocalInstallPath & oemVendor & "_Background.jpg"
+                        If File.Exists(LocalInstallPath & "\" & oemVendor & "_Background.jpg") Then
+                            OemBackground = LocalInstallPath & "\" & oemVendor & "_Background.jpg"
                             Trace.WriteLine("Found LanraLor OEM custom background image file")
                         End If
 
@@ -1712,7 +1712,7 @@ Partial Public Class Wizard
                 Application.DoEvents()
 
                 Dim myParams = String.Format(" /SP- /VERYSILENT /SUPPRESSMSGBOXES /LOG={0}\Log\SqueezeBox.log /NOCANCEL /CLOSEAPPLICATIONS", My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData)
-                If RunInnoSetup(ProcessStepEnum.InstallSqueezeBox, SQServerSetupFileName, InstallTempFolder, myParams) = True Then
+                If RunInnoSetup(ProcessStepEnum.InstallSqueezeBox, SQServerSetupFileName, Path.GetDirectoryName(SQServerSetupFilePath), myParams) = True Then
                     Trace.WriteLine("Successfully Installed SqueezeBox Server")
                 Else
                     Trace.WriteLine("Failed to Install SqueezeBox Server")
