@@ -703,7 +703,7 @@ Partial Class Wizard
         Me.VerifyAccountCmd.Font = New System.Drawing.Font("Arial", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.VerifyAccountCmd.Location = New System.Drawing.Point(0, 3)
         Me.VerifyAccountCmd.Name = "VerifyAccountCmd"
-        Me.VerifyAccountCmd.Size = New System.Drawing.Size(136, TOTAL_NUMSTEPS)
+        Me.VerifyAccountCmd.Size = New System.Drawing.Size(136, 28)
         Me.VerifyAccountCmd.TabIndex = 17
         Me.VerifyAccountCmd.Text = "Verify Logon"
         Me.VerifyAccountCmd.UseVisualStyleBackColor = True
