@@ -339,6 +339,7 @@ Partial Public Class Wizard
 
                 If RunCmd(unInstallCmd, " /S", 300) Then
                     Trace.WriteLine("Previous version of TeamViewer was uninstalled")
+                    bSuccess = True
                 End If
             End If
 
@@ -348,6 +349,7 @@ Partial Public Class Wizard
                 Trace.WriteLine("Uninstalling previous version of TeamViewer: " + uninstallTVbat)
                 If RunCmd("cmd.exe", "/c """ + uninstallTVbat + """", 300) Then
                     Trace.WriteLine("Previous version of TeamViewer was uninstalled")
+                    bSuccess = True
                 End If
             End If
 
