@@ -1,10 +1,11 @@
 /*
  * Looks up and sets up the IIS configuration for the LanraLor web front end. Each method opens its
- * own ServerManager, so no state is shared between calls. The pool check and pool creation act on
- * the same pool name, and creation stages the pool with .NET 4 and the integrated pipeline before
- * committing it. The path lookup reads the physical path of the /LanraLor application under
- * Default Web Site, or builds a path under the default web root when the IIS management files are
- * absent. Every method traces exceptions and swallows them, so callers see only false or null.
+ * own ServerManager and disposes it on return, so no state is shared between calls. The pool check
+ * and pool creation act on the same pool name, and creation stages the pool with .NET 4 and the
+ * integrated pipeline before committing it. The path lookup reads the physical path of the
+ * /LanraLor application under Default Web Site, or builds a path under the default web root when
+ * the IIS management files are absent. Every method traces exceptions and swallows them, so
+ * callers see only false or null.
  */
 namespace LanraLor.Install.IISHelper{
     using System;
@@ -18,7 +19,7 @@ namespace LanraLor.Install.IISHelper{
         {
             try
             {
-                ServerManager serverManager = new ServerManager();
+                using ServerManager serverManager = new ServerManager();
                 foreach (ApplicationPool pool in serverManager.ApplicationPools)
                 {
                     // The third argument makes the match case-insensitive, so a pool named
@@ -41,7 +42,7 @@ namespace LanraLor.Install.IISHelper{
         {
             try
             {
-                ServerManager serverManager = new ServerManager();
+                using ServerManager serverManager = new ServerManager();
                 // Add only stages the pool in memory; nothing reaches the configuration until
                 // CommitChanges below.
                 ApplicationPool applicationPool = serverManager.ApplicationPools.Add("LanraLorAppPool");
@@ -80,7 +81,7 @@ namespace LanraLor.Install.IISHelper{
                     Trace.WriteLine("LanraLor using IIS ServerManager");
                     //Determine the Default Site physical location
 
-                    ServerManager sMan = new ServerManager();
+                    using ServerManager sMan = new ServerManager();
                     if (sMan != null)
                     {
                         Site defaultSite = sMan.Sites["Default Web Site"];

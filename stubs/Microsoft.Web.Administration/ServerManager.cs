@@ -12,10 +12,10 @@ namespace Microsoft.Web.Administration
 
     public enum ManagedPipelineMode { Integrated = 0, Classic = 1 }
 
-    public class ServerManager
+    public class ServerManager : IDisposable
     {
         private readonly string path;
-        private readonly XDocument doc;
+        private XDocument doc;
 
         public ServerManager()
         {
@@ -36,6 +36,14 @@ namespace Microsoft.Web.Administration
             string dir = Path.GetDirectoryName(Path.GetFullPath(path));
             Directory.CreateDirectory(dir);
             doc.Save(path);
+        }
+
+        // Lets go of the loaded configuration; changes not committed are dropped.
+        public void Dispose()
+        {
+            doc = null;
+            ApplicationPools = null;
+            Sites = null;
         }
 
         // Returns the named child element, creating it in memory when absent.
