@@ -49,20 +49,27 @@ Public Class InstallTests
     End Sub
 
     <Fact>
-    Public Sub InstallFromALocalFolderTakesItsFilesAndFailsWithoutWinservice()
+    Public Sub InstallFromALocalFolderTakesItsAndTheVendorsFilesAndFailsWithoutWinservice()
         Dim localFolder As String = Path.Combine(Path.GetTempPath(), "lanralor-local-" & Guid.NewGuid().ToString("N"))
         Dim seed As Process = Process.Start(New ProcessStartInfo("python3", """" & Path.Combine(Path.GetDirectoryName(StubsRun), "seed_s3.py") & """ --local """ & localFolder & """") With {.UseShellExecute = False})
         seed.WaitForExit()
+        Dim webFolder As String = Support.HelperFunctions.GetLanraLorIISPath()
+        File.WriteAllText(webFolder & "\web.config", "<configuration><appSettings /></configuration>")
+        File.Delete(Path.Combine(webFolder, "Images", "Acme_Logo.png"))
         Try
             Dim wiz As Wizard = StartWizard(Sub(w)
                                                 w.LocalInstall = True
                                                 w.LocalInstallPath = localFolder
+                                                w.oemVendor = "Acme"
                                             End Sub)
             WalkToInstall(wiz)
             Assert.Equal("Installation Completed Successfully", wiz.CompleteStatusLbl.Text)
             Assert.All(StubLog("msiexec").Where(Function(line) line.StartsWith("msiexec.exe /i ")), Sub(line) Assert.Contains(localFolder, line))
             Assert.Equal(9, InstalledPackages().Count)
             Assert.Contains("Found LanraLor Windows Service Setup file", InstallLog(wiz))
+            'the vendor's files lie flat in the local folder, beside the packages
+            Assert.Equal("Acme Home", Support.HelperFunctions.LoadAppSettings(webFolder & "\web.config")("OemTitle"))
+            Assert.True(File.Exists(Path.Combine(webFolder, "Images", "Acme_Logo.png")))
             wiz.Close()
 
             File.Delete(Path.Combine(localFolder, "winservice.msi"))
