@@ -766,10 +766,12 @@ Partial Public Class Wizard
     End Sub
 
     ''' <summary>
-    ''' Adds and installs the drivers of an INF folder below the install folder with pnputil.
+    ''' Adds and installs the drivers of an INF folder below the install folder with pnputil; True on
+    ''' success (259: no device plugged in for them; 3010: restart required).
     ''' </summary>
     Public Function RunDriverInstall(ByVal infFolder As String) As Boolean
-        Return RunCmd("pnputil.exe", "/add-driver """ & InstallPath & "\" & infFolder & "\*.inf"" /install", 300)
+        Dim exitCode As Integer = HelperFunctions.RunProcess("pnputil.exe", "/add-driver """ & InstallPath & "\" & infFolder & "\*.inf"" /install", 300)
+        Return exitCode = 0 OrElse exitCode = 259 OrElse exitCode = 3010
     End Function
 
     '------------------------------------------------------------------------------------------
@@ -777,14 +779,16 @@ Partial Public Class Wizard
     '------------------------------------------------------------------------------------------
 
     ''' <summary>
-    ''' Enables Windows features through DISM; True when all of them were enabled.
+    ''' Enables Windows features, with the parent features they need, through DISM; True when all of
+    ''' them were enabled (3010: restart required).
     ''' </summary>
     Public Function InstallFeature(ByVal features As List(Of String)) As Boolean
-        Dim arguments As String = "/online /enable-feature /norestart /quiet"
+        Dim arguments As String = "/online /enable-feature /all /norestart /quiet"
         For Each feature As String In features
             arguments &= " /featurename:" & feature
         Next
-        Return RunCmd("dism.exe", arguments, 1800)
+        Dim exitCode As Integer = HelperFunctions.RunProcess("dism.exe", arguments, 1800)
+        Return exitCode = 0 OrElse exitCode = 3010
     End Function
 
     ''' <summary>
