@@ -223,7 +223,7 @@ Partial Public Class Wizard
     Public Const ZeroConfigRegistryName As String = "ZeroConfigWrapper"
     ''' <summary>
     ''' These three constants are registry value names. The matching auto-implemented properties
-    ''' are declared in Wizard.2.vb.
+    ''' are declared in Wizard.Pages.vb.
     ''' </summary>
     Private Const IsCTPlusRegistryName As String = "CTPlus"
     Private Const DisableAudioRepairRegistryName As String = "DisableAudioRepair"
