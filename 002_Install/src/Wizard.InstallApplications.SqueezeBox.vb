@@ -1189,8 +1189,8 @@ Partial Public Class Wizard
 
                         Trace.WriteLine(String.Format("Copied {0} Control Modules from Templates folder", CreateControlModulesFromTemplates()))
 
-                        'Add Logon as Service Privelege to LanraLor User
-                        If Support.HelperFunctions.SetLogonAsServicePrivelege(DomainNameTB.Text & "\" & UserNameTB.Text) Then
+                        'Add Logon as Service Privilege to LanraLor User
+                        If Support.HelperFunctions.SetLogonAsServicePrivilege(DomainNameTB.Text & "\" & UserNameTB.Text) Then
                             Trace.WriteLine("Successfully added 'Logon as Service' privilege to User: " & DomainNameTB.Text & "\" & UserNameTB.Text)
                         Else
                             Trace.WriteLine("Failed to add 'Logon as Service' privilege to User: " & DomainNameTB.Text & "\" & UserNameTB.Text)

@@ -35,7 +35,7 @@ Partial Public Class Wizard
         Dim vc2005SetupFileName As String = "vcredist_x86.exe"
         Dim vc2010SetupFileName As String = "vcredist_x86_2010.exe"
         Dim vc2015SetupFileName As String = "vcredist_x86_2022.exe"
-        Dim quietTurnedWithNoRestartOnCommandLine As String = " /quiet "
+        Dim quietOnCommandLine As String = " /quiet "
 
         Dim iisAppSettings As SortedList(Of String, String) = Nothing
         Dim oemAppSettings As SortedList(Of String, String) = Nothing
@@ -906,7 +906,7 @@ Partial Public Class Wizard
 
                     ProgressBarStart(ProcessStepEnum.UninstallLanraLorWebSetupApp)
                     Call Application.DoEvents()
-                    If RunMSIExec(ProcessStepEnum.UninstallLanraLorWebSetupApp, "/x " & LanraLorWebSetupAppPrevInstalledVersion & quietTurnedWithNoRestartOnCommandLine) Then
+                    If RunMSIExec(ProcessStepEnum.UninstallLanraLorWebSetupApp, "/x " & LanraLorWebSetupAppPrevInstalledVersion & quietOnCommandLine) Then
                         Trace.WriteLine("Successfully Uninstalled LanraLor Web Setup")
                         ClearAspNetTempFolder("casasetup")
                     Else
@@ -928,7 +928,7 @@ Partial Public Class Wizard
 
                     ProgressBarStart(ProcessStepEnum.UninstallLanraLorWebApp)
                     Call Application.DoEvents()
-                    If RunMSIExec(ProcessStepEnum.UninstallLanraLorWebApp, "/x " & LanraLorWebAppPrevInstalledVersion & quietTurnedWithNoRestartOnCommandLine) Then
+                    If RunMSIExec(ProcessStepEnum.UninstallLanraLorWebApp, "/x " & LanraLorWebAppPrevInstalledVersion & quietOnCommandLine) Then
                         Trace.WriteLine("Successfully Uninstalled LanraLor Web Application")
                         ClearAspNetTempFolder("lanralor")
                     Else
@@ -951,7 +951,7 @@ Partial Public Class Wizard
 
                     ProgressBarStart(ProcessStepEnum.UninstallLanraLorWebApp)
                     Call Application.DoEvents()
-                    If RunMSIExec(ProcessStepEnum.UninstallLanraLorWebApp, "/x " & LanraLorWebApp2GUID & quietTurnedWithNoRestartOnCommandLine) Then
+                    If RunMSIExec(ProcessStepEnum.UninstallLanraLorWebApp, "/x " & LanraLorWebApp2GUID & quietOnCommandLine) Then
                         Trace.WriteLine("Successfully Uninstalled LanraLor Single Page Web Application")
                     Else
                         Trace.WriteLine("Failed to Uninstall LanraLor Single Page Web Application")
@@ -973,7 +973,7 @@ Partial Public Class Wizard
 
                     ProgressBarStart(ProcessStepEnum.UninstallLanraLorWebApp)
                     Call Application.DoEvents()
-                    If RunMSIExec(ProcessStepEnum.UninstallLanraLorWebApp, "/x " & LanraLorXWebAppGUID & quietTurnedWithNoRestartOnCommandLine) Then
+                    If RunMSIExec(ProcessStepEnum.UninstallLanraLorWebApp, "/x " & LanraLorXWebAppGUID & quietOnCommandLine) Then
                         Trace.WriteLine("Successfully Uninstalled LanraLorX Web Application")
                     Else
                         Trace.WriteLine("Failed to Uninstall LanraLorX Web Application")
@@ -992,7 +992,7 @@ Partial Public Class Wizard
                     ProgressBarStart(ProcessStepEnum.UninstallDevTool)
                     Call Application.DoEvents()
 
-                    If RunMSIExec(ProcessStepEnum.UninstallDevTool, "/x " & DevToolGUID & quietTurnedWithNoRestartOnCommandLine) Then
+                    If RunMSIExec(ProcessStepEnum.UninstallDevTool, "/x " & DevToolGUID & quietOnCommandLine) Then
                         Trace.WriteLine("Successfully Uninstalled CasaDev Developer Tool")
                         ClearAspNetTempFolder("casadev")
 
@@ -1028,7 +1028,7 @@ Partial Public Class Wizard
                     ProgressBarStart(ProcessStepEnum.UninstallLanraLorUpgradeService)
                     Call Application.DoEvents()
 
-                    If RunMSIExec(ProcessStepEnum.UninstallLanraLorUpgradeService, "/x " & LanraLorUpgradeSvcGUID & quietTurnedWithNoRestartOnCommandLine) Then
+                    If RunMSIExec(ProcessStepEnum.UninstallLanraLorUpgradeService, "/x " & LanraLorUpgradeSvcGUID & quietOnCommandLine) Then
                         Trace.WriteLine("Successfully Uninstalled LanraLor Upgrade Service")
                     Else
                         Trace.WriteLine("Failed to Uninstall LanraLor Upgrade Service")
@@ -1050,7 +1050,7 @@ Partial Public Class Wizard
                     ProgressBarStart(ProcessStepEnum.UninstallLanraLorIndexerService)
                     Call Application.DoEvents()
 
-                    If RunMSIExec(ProcessStepEnum.UninstallLanraLorIndexerService, "/x " & LanraLorIndexerSvcGUID & quietTurnedWithNoRestartOnCommandLine) Then
+                    If RunMSIExec(ProcessStepEnum.UninstallLanraLorIndexerService, "/x " & LanraLorIndexerSvcGUID & quietOnCommandLine) Then
                         Trace.WriteLine("Successfully Uninstalled LanraLor Indexer Service")
                     Else
                         Trace.WriteLine("Failed to Uninstall LanraLor Indexer Service")
@@ -1072,7 +1072,7 @@ Partial Public Class Wizard
                     ProgressBarStart(ProcessStepEnum.UninstallLanraLorKNXService)
                     Call Application.DoEvents()
 
-                    If RunMSIExec(ProcessStepEnum.UninstallLanraLorKNXService, "/x " & CasaKnxSvcGUID & quietTurnedWithNoRestartOnCommandLine) Then
+                    If RunMSIExec(ProcessStepEnum.UninstallLanraLorKNXService, "/x " & CasaKnxSvcGUID & quietOnCommandLine) Then
                         Trace.WriteLine("Successfully Uninstalled KNX Driver for LanraLor")
                     Else
                         Trace.WriteLine("Failed to Uninstall KNX Driver for LanraLor")
@@ -1094,7 +1094,7 @@ Partial Public Class Wizard
                     ProgressBarStart(ProcessStepEnum.UninstallLanraLorWinService)
                     Call Application.DoEvents()
 
-                    If RunMSIExec(ProcessStepEnum.UninstallLanraLorWinService, "/x " & LanraLorServiceGUID & quietTurnedWithNoRestartOnCommandLine) Then
+                    If RunMSIExec(ProcessStepEnum.UninstallLanraLorWinService, "/x " & LanraLorServiceGUID & quietOnCommandLine) Then
                         Trace.WriteLine("Successfully Uninstalled LanraLor Multi-Room Music Server Service")
                     Else
                         Trace.WriteLine("Failed to Uninstall LanraLor Multi-Room Music Server Service")
@@ -1123,7 +1123,7 @@ Partial Public Class Wizard
                     Call Application.DoEvents()
 
                     Dim upgradeSvcInstallArgs As String
-                    upgradeSvcInstallArgs = quietTurnedWithNoRestartOnCommandLine & " /L* " & Chr(34) & My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Log\UpgradeSvcInstall.log" & Chr(34)
+                    upgradeSvcInstallArgs = quietOnCommandLine & " /L* " & Chr(34) & My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Log\UpgradeSvcInstall.log" & Chr(34)
 
                     If RunMSIExec(ProcessStepEnum.InstallCasaUpgradeService, "/i " & Chr(34) & casaUpgradeSvcSetupFile & Chr(34) & upgradeSvcInstallArgs) Then
                         Trace.WriteLine("Successfully installed LanraLor Upgrade Service")
@@ -1146,7 +1146,7 @@ Partial Public Class Wizard
                     ProgressBarStart(ProcessStepEnum.InstallLanraLorKNXService)
                     Call Application.DoEvents()
                     Dim casaKnxSvcInstallArgs As String
-                    casaKnxSvcInstallArgs = quietTurnedWithNoRestartOnCommandLine & " /L* " & Chr(34) & My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Log\CasaKnxSvcInstall.log" & Chr(34)
+                    casaKnxSvcInstallArgs = quietOnCommandLine & " /L* " & Chr(34) & My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Log\CasaKnxSvcInstall.log" & Chr(34)
                     If RunMSIExec(ProcessStepEnum.InstallLanraLorKNXService, "/i " & Chr(34) & casaKnxSetupFile & Chr(34) & casaKnxSvcInstallArgs) Then
                         Trace.WriteLine("Successfully installed KNX Driver for LanraLor")
                         SaveLatestVersionInstalled("CasaKnxSvc")
@@ -1166,7 +1166,7 @@ Partial Public Class Wizard
                     ProgressBarStart(ProcessStepEnum.InstallLanraLorIndexerService)
 
                     Call Application.DoEvents()
-                    Dim casaIndexerSvcInstallArgs As String = quietTurnedWithNoRestartOnCommandLine & " /L* " & Chr(34) & My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Log\IndexerServiceInstall.log" & Chr(34)
+                    Dim casaIndexerSvcInstallArgs As String = quietOnCommandLine & " /L* " & Chr(34) & My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Log\IndexerServiceInstall.log" & Chr(34)
 
                     If RunMSIExec(ProcessStepEnum.InstallLanraLorIndexerService, "/i " & Chr(34) & casaIndexerSetupFile & Chr(34) & casaIndexerSvcInstallArgs) Then
                         Trace.WriteLine("Successfully installed LanraLor Indexer service")
@@ -1190,7 +1190,7 @@ Partial Public Class Wizard
                 If Not InstallErrors Then
 
                     RunVCRedistAndRegDll(TempInstallPath) ' just make sure and run the MS ATL library installer to make sure we have it
-                    Dim lanraLorSrvInstallArgs As String = quietTurnedWithNoRestartOnCommandLine & " /L* " & Chr(34) & My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Log\WinServiceInstall.log" & Chr(34)
+                    Dim lanraLorSrvInstallArgs As String = quietOnCommandLine & " /L* " & Chr(34) & My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Log\WinServiceInstall.log" & Chr(34)
                     If RunMSIExec(ProcessStepEnum.InstallLanraLorWinService, "/i " & Chr(34) & casaServiceSetupFile & Chr(34) & lanraLorSrvInstallArgs) Then
                         Call RegisterLanraLorHwDll()
 
@@ -1199,7 +1199,7 @@ Partial Public Class Wizard
                         SaveLatestVersionInstalled("winservice")
                         Trace.WriteLine(String.Format("Copied {0} Control Modules from Templates folder", CreateControlModulesFromTemplates()))
 
-                        If Support.HelperFunctions.SetLogonAsServicePrivelege(DomainNameTB.Text & "\" & UserNameTB.Text) Then
+                        If Support.HelperFunctions.SetLogonAsServicePrivilege(DomainNameTB.Text & "\" & UserNameTB.Text) Then
                             Trace.WriteLine("Successfully added 'Logon as Service' privilege to User: " & DomainNameTB.Text & "\" & UserNameTB.Text)
                         Else
                             Trace.WriteLine("Failed to add 'Logon as Service' privilege to User: " & DomainNameTB.Text & "\" & UserNameTB.Text)
@@ -1352,7 +1352,7 @@ Partial Public Class Wizard
                     End If
                 End If
 
-                casaWebSetupInstallArgs = quietTurnedWithNoRestartOnCommandLine & " /L* " & Chr(34) & My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Log\WebSetupInstall.log" & Chr(34) & " TARGETAPPPOOL=" + casaWebSetupAppPool
+                casaWebSetupInstallArgs = quietOnCommandLine & " /L* " & Chr(34) & My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Log\WebSetupInstall.log" & Chr(34) & " TARGETAPPPOOL=" + casaWebSetupAppPool
                 If RunMSIExec(ProcessStepEnum.InstallLanraLorWebSetupApp, "/i " & Chr(34) & casaWebSetupFile & Chr(34) & casaWebSetupInstallArgs) Then
                     Trace.WriteLine("Successfully Installed LanraLor Web Setup")
                     If Support.HelperFunctions.PlatformType() = Support.HelperFunctions.PlatformTypeEnum.x64 Then
@@ -1374,7 +1374,7 @@ Partial Public Class Wizard
                 ProgressBarStart(ProcessStepEnum.InstallLanraLorWebApp)
                 Call Application.DoEvents()
 
-                casaWebSetupInstallArgs = quietTurnedWithNoRestartOnCommandLine & " /L* " & Chr(34) & My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Log\WebServiceInstall.log" & Chr(34) & " TARGETAPPPOOL=" + casaWebSetupAppPool
+                casaWebSetupInstallArgs = quietOnCommandLine & " /L* " & Chr(34) & My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Log\WebServiceInstall.log" & Chr(34) & " TARGETAPPPOOL=" + casaWebSetupAppPool
                 If RunMSIExec(ProcessStepEnum.InstallLanraLorWebApp, "/i " & Chr(34) & casaWebAppFile & Chr(34) & casaWebSetupInstallArgs) Then
                     Trace.WriteLine("Successfully Installed LanraLor Web Service")
                     If Support.HelperFunctions.PlatformType() = Support.HelperFunctions.PlatformTypeEnum.x64 Then
@@ -1397,7 +1397,7 @@ Partial Public Class Wizard
                 ProgressBarStart(ProcessStepEnum.InstallLanraLorWebApp)
                 Call Application.DoEvents()
 
-                casaWebSetupInstallArgs = quietTurnedWithNoRestartOnCommandLine & " /L* " & Chr(34) & My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Log\WebAppInstall.log" & Chr(34) & " TARGETAPPPOOL=" + casaWebSetupAppPool
+                casaWebSetupInstallArgs = quietOnCommandLine & " /L* " & Chr(34) & My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Log\WebAppInstall.log" & Chr(34) & " TARGETAPPPOOL=" + casaWebSetupAppPool
                 If RunMSIExec(ProcessStepEnum.InstallLanraLorWebApp, "/i " & Chr(34) & casaWebAppOnlyFile & Chr(34) & casaWebSetupInstallArgs) Then
                     Trace.WriteLine("Successfully Installed LanraLor Single Page Web")
                     SaveLatestVersionInstalled("casawebapp")
@@ -1413,7 +1413,7 @@ Partial Public Class Wizard
                 ProgressBarStart(ProcessStepEnum.InstallLanraLorWebApp)
                 Call Application.DoEvents()
 
-                casaWebSetupInstallArgs = quietTurnedWithNoRestartOnCommandLine & " /L* " & Chr(34) & My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Log\LanraLorXInstall.log" & Chr(34) & " TARGETAPPPOOL=" + casaWebSetupAppPool
+                casaWebSetupInstallArgs = quietOnCommandLine & " /L* " & Chr(34) & My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Log\LanraLorXInstall.log" & Chr(34) & " TARGETAPPPOOL=" + casaWebSetupAppPool
                 If RunMSIExec(ProcessStepEnum.InstallLanraLorWebApp, "/i " & Chr(34) & lanraLorXWebAppFile & Chr(34) & casaWebSetupInstallArgs) Then
                     Trace.WriteLine("Successfully Installed LanraLorX Web App")
                     SaveLatestVersionInstalled("LanraLorX")
@@ -1440,7 +1440,7 @@ Partial Public Class Wizard
                     InstallStepLbl.Text = Languages.TranslationSvc.GetString("INS_InstallDevToolStep", "Installing Developer Tools...")
                     ProgressBarStart(ProcessStepEnum.InstallDevTool)
                     Call Application.DoEvents()
-                    casaWebSetupInstallArgs = quietTurnedWithNoRestartOnCommandLine & " /L* " & Chr(34) & My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Log\CasaDevInstall.log" & Chr(34) & " TARGETAPPPOOL=" + casaWebSetupAppPool
+                    casaWebSetupInstallArgs = quietOnCommandLine & " /L* " & Chr(34) & My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Log\CasaDevInstall.log" & Chr(34) & " TARGETAPPPOOL=" + casaWebSetupAppPool
                     If RunMSIExec(ProcessStepEnum.InstallDevTool, "/i " & Chr(34) & casaDevToolSetupFile & Chr(34) & casaWebSetupInstallArgs) Then
                         DevToolInstalledVersion = DevToolVersion
                         Trace.WriteLine("Successfully Installed Developer Tools")
@@ -1639,8 +1639,8 @@ Partial Public Class Wizard
                     '------------------------------------------
                     If oemVendor IsNot Nothing Then
                         If System.IO.File.Exists(oemCustomizationImageFile) Then
-                            Dim oemCustomWatmarkImageFile As String = Support.HelperFunctions.GetLanraLorIISPath() & "\Images\" & oemVendor & "_Watermark.png"
-                            System.IO.File.Copy(oemCustomizationImageFile, oemCustomWatmarkImageFile, True)
+                            Dim oemCustomWatermarkImageFile As String = Support.HelperFunctions.GetLanraLorIISPath() & "\Images\" & oemVendor & "_Watermark.png"
+                            System.IO.File.Copy(oemCustomizationImageFile, oemCustomWatermarkImageFile, True)
                             Trace.WriteLine("Successfully copied OEM image file")
                         End If
 
@@ -1717,7 +1717,7 @@ Partial Public Class Wizard
 
                 ProgressBarStart(ProcessStepEnum.InstallBonjour)
                 Call Application.DoEvents()
-                Dim casaBonjourSvcInstallArgs As String = quietTurnedWithNoRestartOnCommandLine & " /L* " & Chr(34) & My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Log\Bonjour.log" & Chr(34)
+                Dim casaBonjourSvcInstallArgs As String = quietOnCommandLine & " /L* " & Chr(34) & My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData & "\Log\Bonjour.log" & Chr(34)
                 If RunMSIExec(ProcessStepEnum.InstallBonjour, "/i " & Chr(34) & bonjourInstallFile & Chr(34) & casaBonjourSvcInstallArgs) Then
                     Trace.WriteLine("Successfully Installed Bonjour")
 

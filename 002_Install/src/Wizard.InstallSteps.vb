@@ -51,7 +51,7 @@ Partial Public Class Wizard
             If File.Exists(pubNubRelayXML) Then
                 Dim xmldoc As New XmlDocument
                 xmldoc.Load(pubNubRelayXML)
-                For Each xmlnp As XmlElement In xmldoc.GetElementsByTagName("AlexaDevice")
+                For Each alexaDevice As XmlElement In xmldoc.GetElementsByTagName("AlexaDevice")
                     Return True
                 Next
             End If
@@ -806,7 +806,7 @@ Partial Public Class Wizard
             Trace.WriteLine("Unable to read IIS's staticContent section: " & ex.Message)
             Return
         End Try
-        For Each mimeType As String() In {New String() {".json", SetJsonMimeTypeArgument}, New String() {".otf", SetOtfMumeTypeArgument}}
+        For Each mimeType As String() In {New String() {".json", SetJsonMimeTypeArgument}, New String() {".otf", SetOtfMimeTypeArgument}}
             If section.SelectSingleNode("//mimeMap[@fileExtension='" & mimeType(0) & "']") Is Nothing Then
                 If RunCmd(appCmd, mimeType(1), 60) Then
                     Trace.WriteLine("Added the " & mimeType(0) & " MIME type to IIS")

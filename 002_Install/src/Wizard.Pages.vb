@@ -505,7 +505,7 @@ Partial Public Class Wizard
     ElseIf Support.HelperFunctions.IsWindows7OrGreater() Then
       features = IIS7_5Args & ";" & DOTNET_40Args
     Else
-      features = II7Args
+      features = IIS7Args
     End If
 
     Dim missing As New List(Of String)

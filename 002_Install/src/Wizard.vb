@@ -358,7 +358,7 @@ Partial Public Class Wizard
     ''' duplicate, and the list argument returns the section as XML so existing entries can be read
     ''' first.
     ''' </summary>
-    Private Const SetOtfMumeTypeArgument As String = " set config /section:staticContent /+""[fileExtension='.otf',mimeType='font/otf']"""
+    Private Const SetOtfMimeTypeArgument As String = " set config /section:staticContent /+""[fileExtension='.otf',mimeType='font/otf']"""
     Private Const GetIISStaticContentSectionArgument As String = " list config /section:staticContent /xml"
     ''' <summary>
     ''' Unlike the other arguments, SetAppPool has no leading space, so a separator must be added
@@ -367,16 +367,16 @@ Partial Public Class Wizard
     Private Const SetAppPool As String = "set apppool /apppool.name:DefaultAppPool /enable32BitAppOnWin64:true"
     ''' <summary>
     ''' All these feature lists are semicolon-separated with no spaces. The four WAS entries in
-    ''' IIS7_5UnusedArgs also appear in DOTNET_40Args and II7Args.
+    ''' IIS7_5UnusedArgs also appear in DOTNET_40Args and IIS7Args.
     ''' </summary>
     Private Const IIS7_5UnusedArgs As String = "IIS-WindowsAuthentication;WAS-WindowsActivationService;WAS-ProcessModel;WAS-NetFxEnvironment;WAS-ConfigurationAPI"
     Private Const DOTNET_45Args As String = "IIS-ASPNET45;IIS-NetFxExtensibility45;WCF-HTTP-Activation45"
     Private Const DOTNET_40Args As String = "IIS-ASPNET;IIS-NetFxExtensibility;WAS-WindowsActivationService;WAS-ProcessModel;WAS-NetFxEnvironment;WAS-ConfigurationAPI;WCF-HTTP-Activation"
     ''' <summary>
-    ''' IIS7_5Args differs from II7Args: it omits IIS-ASPNET, IIS-NetFxExtensibility,
+    ''' IIS7_5Args differs from IIS7Args: it omits IIS-ASPNET, IIS-NetFxExtensibility,
     ''' IIS-LegacyScripts and the WAS entries, and it adds IIS-Performance, IIS-ASP, IIS-CGI and
     ''' NetFx3.
     ''' </summary>
     Private Const IIS7_5Args As String = "IIS-WebServerRole;IIS-WebServer;IIS-CommonHttpFeatures;IIS-StaticContent;IIS-DefaultDocument;IIS-DirectoryBrowsing;IIS-HttpErrors;IIS-ApplicationDevelopment;IIS-HealthAndDiagnostics;IIS-HttpLogging;IIS-LoggingLibraries;IIS-RequestMonitor;IIS-Security;IIS-RequestFiltering;IIS-HttpCompressionStatic;IIS-WebServerManagementTools;IIS-IIS6ManagementCompatibility;IIS-Metabase;IIS-Performance;IIS-WMICompatibility;IIS-ManagementConsole;IIS-ISAPIExtensions;IIS-ISAPIFilter;IIS-ASP;IIS-CGI;NetFx3"
-    Private Const II7Args As String = "IIS-WebServerRole;IIS-WebServer;IIS-CommonHttpFeatures;IIS-StaticContent;IIS-DefaultDocument;IIS-DirectoryBrowsing;IIS-HttpErrors;IIS-ApplicationDevelopment;IIS-ASPNET;IIS-NetFxExtensibility;IIS-ISAPIExtensions;IIS-ISAPIFilter;IIS-HealthAndDiagnostics;IIS-HttpLogging;IIS-LoggingLibraries;IIS-RequestMonitor;IIS-Security;IIS-RequestFiltering;IIS-HttpCompressionStatic;IIS-WebServerManagementTools;IIS-IIS6ManagementCompatibility;IIS-Metabase;IIS-WMICompatibility;IIS-ManagementConsole;IIS-LegacyScripts;WAS-WindowsActivationService;WAS-ProcessModel;WAS-NetFxEnvironment;WAS-ConfigurationAPI"
+    Private Const IIS7Args As String = "IIS-WebServerRole;IIS-WebServer;IIS-CommonHttpFeatures;IIS-StaticContent;IIS-DefaultDocument;IIS-DirectoryBrowsing;IIS-HttpErrors;IIS-ApplicationDevelopment;IIS-ASPNET;IIS-NetFxExtensibility;IIS-ISAPIExtensions;IIS-ISAPIFilter;IIS-HealthAndDiagnostics;IIS-HttpLogging;IIS-LoggingLibraries;IIS-RequestMonitor;IIS-Security;IIS-RequestFiltering;IIS-HttpCompressionStatic;IIS-WebServerManagementTools;IIS-IIS6ManagementCompatibility;IIS-Metabase;IIS-WMICompatibility;IIS-ManagementConsole;IIS-LegacyScripts;WAS-WindowsActivationService;WAS-ProcessModel;WAS-NetFxEnvironment;WAS-ConfigurationAPI"
 End Class

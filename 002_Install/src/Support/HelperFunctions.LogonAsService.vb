@@ -49,7 +49,7 @@ Namespace Support
         ''' Grants account (DOMAIN\user) the right to log on as a service, so the LanraLor services can
         ''' run under it.
         ''' </summary>
-        Public Shared Function SetLogonAsServicePrivelege(ByVal account As String) As Boolean
+        Public Shared Function SetLogonAsServicePrivilege(ByVal account As String) As Boolean
             Try
                 Dim sidSize As Integer = 0, domainSize As Integer = 0, use As Integer
                 LookupAccountName(Nothing, account, Nothing, sidSize, Nothing, domainSize, use)
