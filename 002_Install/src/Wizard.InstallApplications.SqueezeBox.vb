@@ -1654,14 +1654,14 @@ Partial Public Class Wizard
 
                 'Install the LanraLor USB Keypad Driver if Necessary
                 'Version 1.3 is considered the first officially stable version of the driver
-                If 1.3 > InstalledKeypadDriver Then
+                If KeypadDriverVersion > InstalledKeypadDriver Then
                     Me.SubTitle = TranslationSvc.GetString("INS_InstallKeypad", "Installing LanraLor USB Keypad Hub Driver")
                     InstallStepLbl.Text = TranslationSvc.GetString("INS_InstallKeypadStep", "Installing LanraLor USS Keypad Hub Driver...")
                     ProgressBarStart(ProcessStepEnum.InstallLanraLorDrivers)
                     Application.DoEvents()
 
                     If RunDriverInstall("Keypads\INF") = True Then
-                        InstalledKeypadDriver = 1.3
+                        InstalledKeypadDriver = KeypadDriverVersion
                         Trace.WriteLine("Successfully installed LanraLor USB Keypad Hub Driver")
                     Else
                         InstallErrors = True
@@ -1669,14 +1669,14 @@ Partial Public Class Wizard
                     End If
                 End If
 
-                If 1.3 > InstalledTriggerDriver Then
+                If TriggerDriverVersion > InstalledTriggerDriver Then
                     Me.SubTitle = TranslationSvc.GetString("INS_InstallKeypad", "Installing LanraLor Trigger Card Driver")
                     InstallStepLbl.Text = TranslationSvc.GetString("INS_InstallKeypadStep", "Installing LanraLor Trigger Card Driver...")
                     ProgressBarStart(ProcessStepEnum.InstallLanraLorDrivers)
                     Application.DoEvents()
 
                     If RunDriverInstall("Triggers\INF") = True Then
-                        InstalledTriggerDriver = 1.3
+                        InstalledTriggerDriver = TriggerDriverVersion
                         Trace.WriteLine("Successfully installed LanraLor Trigger Card Driver")
                     Else
                         InstallErrors = True

@@ -1671,7 +1671,7 @@ Partial Public Class Wizard
 
                 Title = Languages.TranslationSvc.GetString("INS_InstallComponentsTitle", "Installing Components")
 
-                If InstalledKeypadDriver < 1.3 Then
+                If InstalledKeypadDriver < KeypadDriverVersion Then
                     SubTitle = Languages.TranslationSvc.GetString("INS_InstallKeypad", "Installing LanraLor USB Keypad Hub Driver")
                     InstallStepLbl.Text = Languages.TranslationSvc.GetString("INS_InstallKeypadStep", "Installing LanraLor USS Keypad Hub Driver...")
 
@@ -1679,14 +1679,14 @@ Partial Public Class Wizard
                     Call Application.DoEvents()
 
                     If RunDriverInstall("Keypads\INF") Then
-                        InstalledKeypadDriver = 1.3
+                        InstalledKeypadDriver = KeypadDriverVersion
                         Trace.WriteLine("Successfully installed LanraLor USB Keypad Hub Driver")
                     Else
                         InstallErrors = True
                         Trace.WriteLine("Failed to install LanraLor USB Keypad Hub  Driver")
                     End If
                 End If
-                If InstalledTriggerDriver < 1.3 Then
+                If InstalledTriggerDriver < TriggerDriverVersion Then
                     SubTitle = Languages.TranslationSvc.GetString("INS_InstallKeypad", "Installing LanraLor Trigger Card Driver")
                     InstallStepLbl.Text = Languages.TranslationSvc.GetString("INS_InstallKeypadStep", "Installing LanraLor Trigger Card Driver...")
 
@@ -1694,7 +1694,7 @@ Partial Public Class Wizard
                     Call Application.DoEvents()
 
                     If RunDriverInstall("Triggers\INF") Then
-                        InstalledTriggerDriver = 1.3
+                        InstalledTriggerDriver = TriggerDriverVersion
                         Trace.WriteLine("Successfully installed LanraLor Trigger Card Driver")
                     Else
                         InstallErrors = True
@@ -1798,7 +1798,7 @@ Partial Public Class Wizard
             Call Application.DoEvents()
             InstallErrors = True
             CompleteStatusLbl.Text = Languages.TranslationSvc.GetString("INS_InstallFailed", "Installation Failed")
-            SetPage(6)
+            SetPage(COMPLETE_PAGE)
             Call Application.DoEvents()
 
         End Try

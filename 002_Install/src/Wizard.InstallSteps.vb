@@ -187,7 +187,7 @@ Partial Public Class Wizard
                 If (releaseNumObject IsNot Nothing) Then
                     Dim releaseNum As Long = 0
                     If (Int64.TryParse(CType(releaseNumObject, String), releaseNum)) Then
-                        Return releaseNum < 394254
+                        Return releaseNum < MinimumDotNetRelease
                     End If
                 End If
 
