@@ -39,14 +39,12 @@ Public Class CloudStorage
 
     Public Function DownloadString(ByVal SourceBucket As String, ByVal SourceKey As String) As String
         Try
-            Dim GetObjectRequest As New GetObjectRequest
-            Dim ObjectMetadataRequest As New GetObjectMetadataRequest
             Dim TotalBytes As Long = 0
 
             ' A metadata request runs first to learn the object's size; a size of zero skips the
             ' download and the method returns Nothing without raising an error.
             Dim MetadataResponse As GetObjectMetadataResponse = _client.GetObjectMetadata(New GetObjectMetadataRequest With {.BucketName = SourceBucket, .Key = SourceKey})
-                TotalBytes = MetadataResponse.ContentLength
+            TotalBytes = MetadataResponse.ContentLength
 
             If TotalBytes > 0 Then
                 Using ObjectResponse As GetObjectResponse = _client.GetObject(New GetObjectRequest With {.BucketName = SourceBucket, .Key = SourceKey})
@@ -87,7 +85,7 @@ Public Class CloudStorage
             Dim BytesDownloaded As Long = 0
 
             Dim MetadataResponse As GetObjectMetadataResponse = _client.GetObjectMetadata(New GetObjectMetadataRequest With {.BucketName = SourceBucket, .Key = SourceKey})
-                TotalBytes = MetadataResponse.ContentLength
+            TotalBytes = MetadataResponse.ContentLength
 
             If TotalBytes > 0 Then
                 Using ObjectResponse As GetObjectResponse = _client.GetObject(New GetObjectRequest With {.BucketName = SourceBucket, .Key = SourceKey})

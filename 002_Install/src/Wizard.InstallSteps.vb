@@ -466,23 +466,23 @@ Partial Public Class Wizard
             End If
 
         Else
-            Dim fullPath As Object = installPath + "\" + fileName
+            Dim fullPath As String = installPath + "\" + fileName
             Dim md5Hash As String = DownloadStringFromCloud(BucketName, prefix + "/" + md5HashFileName)
-            If (HelperFunctions.DidVerifyFileUsingMD5Hash(CStr(fullPath), md5Hash)) Then
+            If (HelperFunctions.DidVerifyFileUsingMD5Hash(fullPath, md5Hash)) Then
                 Trace.WriteLine(String.Format("File {0}: Is already downloaded", fullPath))
-                Return CStr(fullPath)
+                Return fullPath
             Else
                 Trace.WriteLine("Downloading: " + BucketName + ":" + prefix + "/" + fileName)
-                If DownloadFileFromCloud(BucketName, prefix + "/" + fileName, CStr(fullPath)) Then
-                    If HelperFunctions.DidVerifyFileUsingMD5Hash(CStr(fullPath), md5Hash) Then
+                If DownloadFileFromCloud(BucketName, prefix + "/" + fileName, fullPath) Then
+                    If HelperFunctions.DidVerifyFileUsingMD5Hash(fullPath, md5Hash) Then
                         Trace.WriteLine(String.Format("Successfully downloaded file: {0}", fullPath))
-                        Return CStr(fullPath)
+                        Return fullPath
                     Else
                         Trace.WriteLine(String.Format("Downloaded file does not match its md5 hash: {0}", fullPath))
                         Try
-                            IO.File.Delete(CStr(fullPath))
+                            IO.File.Delete(fullPath)
                         Catch ex As Exception
-                            Trace.WriteLine("Unable to delete file " + CStr(fullPath) + ": " + ex.ToString())
+                            Trace.WriteLine("Unable to delete file " + fullPath + ": " + ex.ToString())
                         End Try
                     End If
                 Else
