@@ -129,12 +129,12 @@ Partial Public Class Wizard
     '################################################################################################
     'Global Install Parameters
     '################################################################################################
-    Public Shared Event OnButtonClick As OnButtonClickEventHandler
     ''' <summary>
     ''' All five events are Shared, so a handler attached with AddHandler belongs to the class
     ''' rather than to one Wizard instance. It stays attached across every instance until
     ''' RemoveHandler detaches it, and it keeps its target object reachable meanwhile.
     ''' </summary>
+    Public Shared Event OnButtonClick As OnButtonClickEventHandler
     Public Shared Event OnPageUnload As OnPageUnloadEventHandler
     Public Shared Event OnPageLoad As OnPageLoadEventHandler
     Public Shared Event OnFinish As OnFinishEventHandler
@@ -172,20 +172,20 @@ Partial Public Class Wizard
     Private Const LanraLorXAppRegistryKeyName As String = "LanraLorXApp"
 
     'KeypadDrive Parameters
-    Private Const KeypadDriverVersion As Double = 1.3
     ''' <summary>
     ''' Driver versions are Doubles, so they compare numerically rather than as version parts. 1.10
     ''' equals 1.1 and counts as lower than 1.3, and InstalledKeypadDriver starts at 0, which is
     ''' below any positive constant.
     ''' </summary>
+    Private Const KeypadDriverVersion As Double = 1.3
     Private Const KeypadDriverValueName As String = "KeypadDriverVersion"
 
     'TriggerDriver Parameters
-    Private Const TriggerDriverVersion As Double = 1.3 'Backplane Serial Driver
     ''' <summary>
     ''' Same Double comparison as the keypad driver: InstalledTriggerDriver starts at 0.0, so it
     ''' reads as older than 1.3 until a real value is stored.
     ''' </summary>
+    Private Const TriggerDriverVersion As Double = 1.3 'Backplane Serial Driver
     Private Const TriggerDriverValueName As String = "TriggerDriverVersion" 'Backplane Serial Driver
 
     'VCLibs Parameters
@@ -291,12 +291,12 @@ Partial Public Class Wizard
     Private Const Win10x64PatchMD5HashFileName As String = "windows10.0-kb4074588-x64_baac70613d5503dcd3e652ac24b7f432f3579eef.md5"
 
     '.NET Framework Parameters
-    Private Const DotNetV4VersionRegKey As String = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Net Framework Setup\NDP\v4\Full"
     ''' <summary>
     ''' The key path starts with the full hive name, which is the form Registry.GetValue accepts. If
     ''' the key is missing, GetValue returns Nothing; if only the Release value is missing, it
     ''' returns the default passed in.
     ''' </summary>
+    Private Const DotNetV4VersionRegKey As String = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Net Framework Setup\NDP\v4\Full"
     Private Const DotNetReleaseRegName As String = "Release"
     Private Const MinimumDotNetRelease As Integer = 394254
     ''' <summary>
@@ -329,11 +329,11 @@ Partial Public Class Wizard
     Private Const SplashtopServiceDisplayName As String = "Splashtop® Remote Service"
 
     'TeamViewer Parameters
-    Private Const TeamViewerVersion As Double = 15
     ''' <summary>
     ''' Stored as a Double, so a version read elsewhere must be parsed as a number before comparing;
     ''' 15 compares as greater than 14.9.
     ''' </summary>
+    Private Const TeamViewerVersion As Double = 15
     Private Const SkipTeamViewerInstallRegistryKeyName As String = "SkipTeamViewerInstall"
     Private Const ForceTeamViewerInstallRegistryKeyName As String = "ForceTeamViewerInstall"
     Private Const TeamViewerRegistryKeyName As String = "TeamViewer"
@@ -351,13 +351,13 @@ Partial Public Class Wizard
     Private Const TV14HostMSIMD5HashFileName As String = "TeamViewer_Host.md5"
 
     'IIS Parameters
-    Private Const SetJsonMimeTypeArgument As String = " set config /section:staticContent /+""[fileExtension='.json',mimeType='application/json']"""
     ''' <summary>
     ''' The set arguments start with a space so they append directly after the command-line tool's
     ''' path. Adding an extension that is already in the staticContent collection is rejected as a
     ''' duplicate, and the list argument returns the section as XML so existing entries can be read
     ''' first.
     ''' </summary>
+    Private Const SetJsonMimeTypeArgument As String = " set config /section:staticContent /+""[fileExtension='.json',mimeType='application/json']"""
     Private Const SetOtfMimeTypeArgument As String = " set config /section:staticContent /+""[fileExtension='.otf',mimeType='font/otf']"""
     Private Const GetIISStaticContentSectionArgument As String = " list config /section:staticContent /xml"
     ''' <summary>
