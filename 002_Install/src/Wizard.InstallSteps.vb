@@ -523,8 +523,8 @@ Partial Public Class Wizard
     End Function
 
     Public Sub InstallTeamViewer()
-        Dim msiFileExists As String = Nothing
-        Dim settingsFileExists As String = Nothing
+        Dim msiFile As String = Nothing
+        Dim settingsFile As String = Nothing
 
         ' See if the folder C:\ProgramData\DordaLix\Install exists
         Dim installPath As String = My.Computer.FileSystem.SpecialDirectories.Temp
@@ -536,11 +536,11 @@ Partial Public Class Wizard
         End Try
 
         ' Downloading TeamViewer settings file
-        settingsFileExists = DownloadSharedFile(installPath, TV15SettingsFileName, TV15SettingsMD5HashFileName)
+        settingsFile = DownloadSharedFile(installPath, TV15SettingsFileName, TV15SettingsMD5HashFileName)
         ' Downloading TeamViewer MSI file
-        msiFileExists = DownloadSharedFile(installPath, TV15HostMSIFileName, TV15HostMSIMD5HashFileName)
+        msiFile = DownloadSharedFile(installPath, TV15HostMSIFileName, TV15HostMSIMD5HashFileName)
 
-        If msiFileExists IsNot Nothing AndAlso settingsFileExists IsNot Nothing Then
+        If msiFile IsNot Nothing AndAlso settingsFile IsNot Nothing Then
 
             ' Uninstall TeamViewer from the current location
             Dim unInstallCmd As String = My.Computer.FileSystem.SpecialDirectories.ProgramFiles + "\TeamViewer\Uninstall.exe"
@@ -577,8 +577,8 @@ Partial Public Class Wizard
                 '                       APITOKEN                         The API token (is available in TeamViewer Management Console → "Edit Profile")
                 
                 ' SETTINGSFILE only works for TeamViewer 15 and higher
-                Dim TV15Options As String = String.Format(" /qn CUSTOMCONFIGID=<CUSTOM_CONFIG_ID> APITOKEN=<API_TOKEN> SETTINGSFILE={0} ASSIGNMENTOPTIONS=""--alias {1} --grant-easy-access --reassign --group-id <GROUP_ID>""", settingsFileExists, macAddress)
-                If RunMSIExec(ProcessStepEnum.InstallDevTool, "/i """ + msiFileExists + """" + TV15Options) Then
+                Dim TV15Options As String = String.Format(" /qn CUSTOMCONFIGID=<CUSTOM_CONFIG_ID> APITOKEN=<API_TOKEN> SETTINGSFILE={0} ASSIGNMENTOPTIONS=""--alias {1} --grant-easy-access --reassign --group-id <GROUP_ID>""", settingsFile, macAddress)
+                If RunMSIExec(ProcessStepEnum.InstallDevTool, "/i """ + msiFile + """" + TV15Options) Then
                     HelperFunctions.SaveSoftwareRegistryKeyValue("HKEY_LOCAL_MACHINE\SOFTWARE\DordaLix\LanraLor", TeamViewerRegistryKeyName, Convert.ToString(TeamViewerVersion))
                     HelperFunctions.SaveSoftwareRegistryKeyValue("HKEY_LOCAL_MACHINE\SOFTWARE\DordaLix\LanraLor", TeamViewerMACRegistryKeyName, macAddress)
 
