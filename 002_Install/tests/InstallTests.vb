@@ -4,7 +4,7 @@ Imports Amazon.S3.Model
 
 ''' <summary>
 ''' The install page's runs: from the cloud, from a local folder, with an OEM vendor, the IIS page and
-''' the steps of Wizard.3.vb.
+''' the steps of Wizard.InstallSteps.vb.
 ''' </summary>
 Public Class InstallTests
     Inherits WizardTestBase
